@@ -1,0 +1,33 @@
+namespace Renroria.Web.Controls
+{
+    public class WebRadioButton : WebControl
+    {
+        /// <summary>
+        /// Only true clicks the button; false and null do nothing, so a radio button cannot be
+        /// cleared here.
+        /// </summary>
+        public virtual void Enter(bool? value)
+        {
+            if (value == null)
+            {
+                return;
+            }
+            if (value.Value)
+            {
+                WaitForElementClickable();
+                MoveToElement();
+                StartHighlight();
+                ClickOnElement();
+                StopHighlight();
+            }
+        }
+
+
+        public virtual bool Value
+        {
+            get { return Selected; }
+            // Setting false does nothing.
+            set { Enter(value); }
+        }
+    }
+}

@@ -1,0 +1,59 @@
+using OpenQA.Selenium;
+
+namespace Renroria.Web.Controls
+{
+    public class WebRangeSlider : WebControl
+    {
+        /// <summary>
+        /// Moves the slider with arrow keys, one press per unit of delta.
+        /// </summary>
+        public override void Enter(string value)
+        {
+            WaitForElementClickable();
+            StartHighlight();
+            var delta = 0;
+            var direction = true;
+            var thisSlider = GetAttribute("value");
+            // Both values must parse as integers, or FormatException is thrown.
+            var providedSlider = int.Parse(value);
+            var currentSlider = int.Parse(thisSlider);
+            if (providedSlider < 0)
+            {
+                direction = false;
+                providedSlider = providedSlider*-1;
+                // A negative input moves left by |input| + current. Example: current 3, input -2
+                // gives 5 left presses.
+                delta = providedSlider + currentSlider;
+            }
+            else
+            {
+                // When the target is not above the current value, delta is zero or less and no key
+                // is sent.
+                delta = providedSlider - currentSlider;
+            }
+
+            for (var step = 0; step < delta; step++)
+            {
+                if (direction)
+                {
+                    SendKeys(Keys.ArrowRight);
+                }
+                else if (!direction)
+                {
+                    SendKeys(Keys.ArrowLeft);
+                }
+            }
+            StopHighlight();
+        }
+
+        public virtual string Min
+        {
+            get { return GetAttribute("min"); }
+        }
+
+        public virtual string Max
+        {
+            get { return GetAttribute("max"); }
+        }
+    }
+}

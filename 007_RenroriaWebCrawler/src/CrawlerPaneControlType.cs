@@ -1,0 +1,13 @@
+namespace Renroria.Web.Crawler
+{
+    /// <summary>
+    /// Categories for classifying a crawled control.
+    /// </summary>
+    public enum CrawlerPaneControlType
+    {
+        Menu,
+        Component,
+        Page,
+        Ignored
+    }
+}

@@ -1,0 +1,12 @@
+using System.Xml.Serialization;
+
+namespace Renroria.Web.ObjectRepository
+{
+	/// <summary>
+	/// Elements are compared through GetHashCode, which ObjectRepositoryControl overrides.
+	/// </summary>
+	public interface IObjectRepositoryElement
+	{
+		int GetHashCode();
+	}
+}

@@ -1,0 +1,8 @@
+using System.Windows.Forms;
+
+namespace FenleLia
+{
+    public partial class UserControlWebBrowser : UserControl
+    {
+    }
+}
