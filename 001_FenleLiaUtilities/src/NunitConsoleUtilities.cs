@@ -48,7 +48,9 @@ namespace FenleLia.Utilities
             // overwrite each other's script.
             NunitConsoleUtilities.CreateNunitTestBatchFile(batFile, configuration);
 
-            ProcessStartInfo processInfo = new ProcessStartInfo(batFile);
+            // A batch file is started through the command interpreter, as Windows does.
+            ProcessStartInfo processInfo = new ProcessStartInfo("cmd.exe", string.Format("/c \"{0}\"", batFile));
+            processInfo.UseShellExecute = false;
 
             // Relative paths inside the script resolve against the output directory.
             processInfo.WorkingDirectory = Path.GetDirectoryName(configuration.OutputFile);
@@ -163,17 +165,16 @@ namespace FenleLia.Utilities
                 }
             }
 
-            // Example: "C:\t\nunit3-console.exe" "C:\a\Tests.dll" --config=Debug  /result
+            // Example: "C:\t\nunit3-console.exe" "C:\a\Tests.dll" --config=Debug  --result=
             // "C:\out\r.xml".
-            linesToWriteToFile.Add(string.Format("\"{0}\" \"{1}\" {2} /result \"{3}\"", nunitConsole, configuration.SourceFile, options, configuration.OutputFile));
+            linesToWriteToFile.Add(string.Format("\"{0}\" \"{1}\" {2} --result=\"{3}\"", nunitConsole, configuration.SourceFile, options, configuration.OutputFile));
             linesToWriteToFile.Add(string.Format(""));
             // Brackets and quotes keep the comparison valid if errorlevel expands to nothing.
             linesToWriteToFile.Add(string.Format(@"if NOT [""%errorlevel%""]==[""0""] ("));
             // Pauses only on failure so the console window stays open for reading.
             linesToWriteToFile.Add(string.Format(@"    pause"));
             linesToWriteToFile.Add(string.Format(@"    exit /b %errorlevel%"));
-            linesToWriteToFile.Add(string.Format(")"));
-            linesToWriteToFile.Add(string.Format("else ("));
+            linesToWriteToFile.Add(string.Format(") else ("));
             // Short wait on success, then the exit code is passed back as the process exit code.
             linesToWriteToFile.Add(string.Format(@"    timeout /t 1"));
             linesToWriteToFile.Add(string.Format(@"    exit /b %errorlevel%"));

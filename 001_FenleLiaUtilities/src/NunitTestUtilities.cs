@@ -116,9 +116,9 @@ namespace FenleLia.Utilities
             if (string.IsNullOrEmpty(file) == true)
                 return 0;
 
-            // Counts every attribute starting with "[Test", including [TestFixture] and
-            // [TestCase], so counts can exceed the number of test methods.
-            var pattern = @"\[Test";
+            // Counts the [Test] attributes, whole word only, so [TestFixture], [TestCase] and
+            // [TestcaseID] are not counted.
+            var pattern = @"\[Test\b";
 
             // The IsMatch check only skips building a collection; Matches alone would return 0
             // too.

@@ -64,7 +64,7 @@ namespace FenleLia.Utilities
 		{
 			// Project-relative path, so it can match EvaluatedInclude. Example:
 			// "C:\src\App\Models\A.cs" with project "C:\src\App\App.csproj" becomes "Models\A.cs".
-			fileName = fileName.Replace(Path.GetDirectoryName(projectFile) + @"\", "");
+			fileName = fileName.Replace(Path.GetDirectoryName(projectFile) + Path.DirectorySeparatorChar, "");
 
 			Project msBuildProject = new Project(projectFile);
 
@@ -148,7 +148,9 @@ namespace FenleLia.Utilities
 			String batFile = Path.Combine(configuration.WorkingDirectory, "VisualStudioBuild.bat");
 			SaveVisualStudioBuildBatchFile(batFile, configuration.SolutionFile, configuration.ProjectConfiguration);
 
-			ProcessStartInfo processStartInfo = new ProcessStartInfo(batFile);
+			// A batch file is started through the command interpreter, as Windows does.
+			ProcessStartInfo processStartInfo = new ProcessStartInfo("cmd.exe", String.Format("/c \"{0}\"", batFile));
+			processStartInfo.UseShellExecute = false;
 			processStartInfo.WorkingDirectory = configuration.WorkingDirectory;
 
 			//RUN the build batch file and WAIT until complete, before continuing on...
@@ -200,8 +202,7 @@ namespace FenleLia.Utilities
 			lines.Add(String.Format(@"if NOT [""%errorlevel%""]==[""0""] ("));
 			lines.Add(String.Format(@"    pause"));
 			lines.Add(String.Format(@"    exit /b %errorlevel%"));
-			lines.Add(String.Format(@")"));
-			lines.Add(String.Format(@"else ("));
+			lines.Add(String.Format(@") else ("));
 			lines.Add(String.Format(@"    timeout /t 1"));
 			lines.Add(String.Format(@"    exit /b %errorlevel%"));
 			lines.Add(String.Format(@")"));

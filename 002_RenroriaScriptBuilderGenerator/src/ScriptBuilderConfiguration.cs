@@ -56,13 +56,12 @@ namespace Renroria.ScriptBuilder.Generator
         }
 
         /// <summary>
-        /// The setter is private and no assignment is visible here, so the list must already exist
-        /// before the generator enumerates it.
+        /// The setter is private; callers add the steps to the list, which starts empty.
         /// </summary>
         public List<ScriptBuilderConfigurationActionword> ListOfActionwords
         {
             get;
             private set;
-        }
+        } = new List<ScriptBuilderConfigurationActionword>();
     }
 }

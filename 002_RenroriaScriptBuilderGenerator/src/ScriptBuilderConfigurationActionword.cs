@@ -39,10 +39,10 @@ namespace Renroria.ScriptBuilder.Generator
         {
             get;
             private set;
-        }
+        } = new List<ScriptBuilderConfigurationActionwordParameter>();
 
         /// <summary>
-        /// This adds to ListOfParameters, which has a private setter and must already be non-null.
+        /// This adds to ListOfParameters, which has a private setter and starts empty.
         /// </summary>
         public void AddParameter(string name, string type)
         {

@@ -20,15 +20,21 @@ namespace Renroria.ScriptBuilder.Generator
     {
         protected ObjectRepositoryParserProject objectRepository;
         /// <summary>
-        /// Holds only the "ValidationPage" container that LoadObjectRepositoryPostProcess adds, so
-        /// each further load adds another copy.
+        /// Holds only the "ValidationPage" container that LoadObjectRepositoryPostProcess adds.
         /// </summary>
         protected ObjectRepositoryParserProject objectRepositoryValidation;
+
+        public ScriptBuilderProject()
+        {
+            objectRepository = new ObjectRepositoryParserProject();
+            objectRepositoryValidation = new ObjectRepositoryParserProject();
+        }
         
         public void LoadObjectRepositoryFiles(string directory)
         {
             objectRepository.LoadObjectRepository(directory);
-            // Runs after every load, so calling this twice lists each assertion twice.
+            // The validation page is built anew on every load, so each assertion is listed once.
+            objectRepositoryValidation.listOfPages.Clear();
             LoadObjectRepositoryPostProcess();
         }
         

@@ -23,7 +23,7 @@ namespace Renroria.Web.CodeGenerator
 		private bool _includeFillForms;
 		private bool _generateDirectories;
 		private bool _overwriteExistingFiles;
-		private List<CodeGeneratorConfigurationCommand> _listOfCommands;
+		private List<CodeGeneratorConfigurationCommand> _listOfCommands = new List<CodeGeneratorConfigurationCommand>();
 
 		public string ProjectName {
 			get { return _projectName; }
@@ -93,11 +93,7 @@ namespace Renroria.Web.CodeGenerator
 			}
 		}
 
-		/// <summary>
-		/// Internal, unlike the other flags, so callers outside this assembly cannot switch
-		/// directory generation on or off.
-		/// </summary>
-		internal bool GenerateDirectories {
+		public bool GenerateDirectories {
 			get { return _generateDirectories; }
 			set { _generateDirectories = value; }
 		}
@@ -108,8 +104,8 @@ namespace Renroria.Web.CodeGenerator
 		}
 
 		/// <summary>
-		/// Starts as null until assigned; only code in this assembly can replace the list, though
-		/// any caller can still add or remove commands on the returned instance.
+		/// Starts empty; only code in this assembly can replace the list, though any caller can
+		/// still add or remove commands on the returned instance.
 		/// </summary>
 		public List<CodeGeneratorConfigurationCommand> ListOfCommands {
 			get { return _listOfCommands; }

@@ -28,6 +28,12 @@ namespace Renroria.Web.CodeGenerator
         protected GenericObjectRepository objectRepository;
         protected CodeGeneratorConfiguration configuration;
 
+        public GenericCodeGenerator(GenericObjectRepository objectRepository, CodeGeneratorConfiguration configuration)
+        {
+            this.objectRepository = objectRepository;
+            this.configuration = configuration;
+        }
+
         public void Execute()
         {
             // Check configuration
@@ -214,18 +220,18 @@ namespace Renroria.Web.CodeGenerator
             // Verify directory
             if (Directory.Exists(directory))
             {
-                // Go through all pages
-                foreach (ObjectRepositoryPage page in this.objectRepository.GetListOfPages())
+                // Go through all menus, components and pages
+                foreach (ObjectRepositoryContainer container in this.objectRepository.GetListOfMenus().Cast<ObjectRepositoryContainer>().Concat(this.objectRepository.GetListOfComponents()).Concat(this.objectRepository.GetListOfPages()))
                 {
                     // Controls
-                    foreach (ObjectRepositoryControl control in page.ListOfControls)
+                    foreach (ObjectRepositoryControl control in container.ListOfControls)
                     {
                         string customControlFileName = null;
                         string parentClass = FindCustomControlParentClass(control);
                         if (!String.IsNullOrEmpty(parentClass))
                         {
                             customControlFileName = directory + "\\" + control.Type + ".cs";
-                            // Several pages can hold controls of the same type, and they all map
+                            // Several containers can hold controls of the same type, and they all map
                             // to the same file. The first one found writes the file and later ones
                             // are skipped. An existing custom control file is never regenerated,
                             // whatever OverwriteExistingFiles says.

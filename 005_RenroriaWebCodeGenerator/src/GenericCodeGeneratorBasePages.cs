@@ -236,8 +236,8 @@ namespace Renroria.Web.CodeGenerator
             // corrupt the namespace token.
             ReplaceTokenIntListOfLines(listOfLines, "$namespace", configuration.NameSpaceRepository);
             ReplaceTokenIntListOfLines(listOfLines, "$name", "BaseMenu");
-            // "$baseName" also starts with "$name", so the replacement above has already changed
-            // it to "BaseMenuBaseName"; this call therefore matches nothing.
+            // "$baseName" does not start with "$name" (Replace is case-sensitive), so the
+            // replacement above leaves it for this call.
             ReplaceTokenIntListOfLines(listOfLines, "$baseName", "PageObject");
 
             return listOfLines;

@@ -5,6 +5,11 @@ namespace Renroria.Web.Controls
 {
     public class WebCheckBox : WebControl
     {
+        public WebCheckBox(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         /// <summary>
         /// A null value leaves the checkbox as it is. It is clicked only when its current state
         /// differs from the requested one, so calling again with the same value changes nothing.

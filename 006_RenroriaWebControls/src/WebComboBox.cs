@@ -13,6 +13,11 @@ namespace Renroria.Web.Controls
     /// </summary>
     public class WebComboBox : WebControl
     {
+        public WebComboBox(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         public override void Enter(string value)
         {
             if (value == null)

@@ -169,6 +169,12 @@ namespace Renroria.Web.Controls
         }
 
 
+        protected WebControl(IWebDriver driver, By locator)
+        {
+            Driver = driver;
+            Locator = locator;
+        }
+
         #region Virtual methods
 
         /// <summary>

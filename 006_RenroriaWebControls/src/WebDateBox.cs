@@ -4,6 +4,11 @@ namespace Renroria.Web.Controls
 {
     public class WebDateBox : WebControl
     {
+        public WebDateBox(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         /// <summary>
         /// Keys are sent without clearing, so the date input's own handling decides the result;
         /// null leaves the field untouched.
@@ -23,7 +28,7 @@ namespace Renroria.Web.Controls
         /// <summary>
         /// Sends a single Delete keystroke rather than emptying the field.
         /// </summary>
-        public virtual void Clear()
+        public override void Clear()
         {
             WaitForElementClickable();
             MoveToElement();

@@ -1,7 +1,14 @@
+using OpenQA.Selenium;
+
 namespace Renroria.Web.Controls
 {
     public class WebLabel : WebControl
     {
+        public WebLabel(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         public override string Value
         {
             get

@@ -11,6 +11,11 @@ namespace Renroria.Web.Controls
     /// </summary>
     public class WebLinks : WebControl
     {
+        public WebLinks(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         public string ListOfLinkTexts { get; set; }
 
         public override void Click()

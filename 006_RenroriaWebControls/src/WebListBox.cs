@@ -8,6 +8,11 @@ namespace Renroria.Web.Controls
 {
     public class WebListBox : WebComboBox
     {
+        public WebListBox(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         public override void Enter(string value)
         {
             if (value != null)

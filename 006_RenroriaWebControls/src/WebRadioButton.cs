@@ -1,7 +1,14 @@
+using OpenQA.Selenium;
+
 namespace Renroria.Web.Controls
 {
     public class WebRadioButton : WebControl
     {
+        public WebRadioButton(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         /// <summary>
         /// Only true clicks the button; false and null do nothing, so a radio button cannot be
         /// cleared here.

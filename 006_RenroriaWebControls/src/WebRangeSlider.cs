@@ -4,6 +4,11 @@ namespace Renroria.Web.Controls
 {
     public class WebRangeSlider : WebControl
     {
+        public WebRangeSlider(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         /// <summary>
         /// Moves the slider with arrow keys, one press per unit of delta.
         /// </summary>
@@ -27,9 +32,13 @@ namespace Renroria.Web.Controls
             }
             else
             {
-                // When the target is not above the current value, delta is zero or less and no key
-                // is sent.
+                // A target below the current value moves left by the difference.
                 delta = providedSlider - currentSlider;
+                if (delta < 0)
+                {
+                    direction = false;
+                    delta = -delta;
+                }
             }
 
             for (var step = 0; step < delta; step++)

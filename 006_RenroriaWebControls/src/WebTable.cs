@@ -14,6 +14,17 @@ namespace Renroria.Web.Controls
 
     public class WebTable : WebControl
     {
+        public WebTable(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+            this.driver = driver;
+            // One entry per control type, since ContainsClickablesPattern rejects unknown
+            // types; links and buttons are what a record is activated through.
+            clickablePatterns = Enum.GetNames(typeof(ControlTypes)).ToDictionary(name => name, name => new List<string>());
+            clickablePatterns[ControlTypes.WebLink.ToString()].Add("a");
+            clickablePatterns[ControlTypes.WebButton.ToString()].AddRange(new[] { "button", "input[@type='button']", "input[@type='submit']" });
+        }
+
 
         /// <summary>
         /// Maps a ControlTypes member name to its registered XPath node tests. Every pattern in

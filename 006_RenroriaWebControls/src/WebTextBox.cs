@@ -1,7 +1,14 @@
+using OpenQA.Selenium;
+
 namespace Renroria.Web.Controls
 {
     public class WebTextBox : WebControl
     {
+        public WebTextBox(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         public override void Enter(string value)
         {
             if (value == null)

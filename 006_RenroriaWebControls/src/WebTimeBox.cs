@@ -4,6 +4,11 @@ namespace Renroria.Web.Controls
 {
     public class WebTimeBox : WebControl
     {
+        public WebTimeBox(IWebDriver driver, By locator)
+            : base(driver, locator)
+        {
+        }
+
         /// <summary>
         /// Keys are appended without clearing the field; null leaves it unchanged.
         /// </summary>
@@ -22,7 +27,7 @@ namespace Renroria.Web.Controls
         /// <summary>
         /// Sends only one Delete keystroke.
         /// </summary>
-        public virtual void Clear()
+        public override void Clear()
         {
             WaitForElementClickable();
             MoveToElement();

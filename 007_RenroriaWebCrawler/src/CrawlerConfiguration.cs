@@ -5,8 +5,7 @@ namespace Renroria.Web.Crawler
 {
   /// <summary>
   /// Settings for one crawl run. The list properties have internal setters, so code outside this
-  /// assembly can fill the existing lists but cannot replace them; they start out null until
-  /// assigned.
+  /// assembly can fill the existing lists but cannot replace them; they start out empty.
   /// </summary>
   public class CrawlerConfiguration
   {
@@ -19,21 +18,21 @@ namespace Renroria.Web.Crawler
     /// true.
     /// </summary>
     private string identifierLocator;
-    private List<CrawlerConfigurationPaneControl> listOfPaneControls;
-    private List<CrawlerConfigurationCrawlerControl> listOfCrawlerControls;
+    private List<CrawlerConfigurationPaneControl> listOfPaneControls = new List<CrawlerConfigurationPaneControl>();
+    private List<CrawlerConfigurationCrawlerControl> listOfCrawlerControls = new List<CrawlerConfigurationCrawlerControl>();
     /// <summary>
     /// Controls the crawler must not act on, using the same name and locator shape as
     /// ListOfCrawlerControls.
     /// </summary>
-    private List<CrawlerConfigurationCrawlerControl> listOfRestrictedCrawlerControls;
+    private List<CrawlerConfigurationCrawlerControl> listOfRestrictedCrawlerControls = new List<CrawlerConfigurationCrawlerControl>();
     /// <summary>
     /// Links the crawler must not follow.
     /// </summary>
-    private List<string> listOfRestrictedLinks;
+    private List<string> listOfRestrictedLinks = new List<string>();
     /// <summary>
     /// Links visited in addition to those found on pages reached from ApplicationURL.
     /// </summary>
-    private List<string> listOfAdditionalLinks;
+    private List<string> listOfAdditionalLinks = new List<string>();
     private bool waitForDocumentCompleted;
     private bool waitForJQueryCompleted;
     /// <summary>

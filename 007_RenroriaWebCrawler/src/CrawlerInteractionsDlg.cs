@@ -25,6 +25,11 @@ namespace Renroria.Web.Crawler
         private System.Windows.Forms.StatusStrip statusStrip;
         private System.Windows.Forms.ToolStripStatusLabel lblStatusLabel;
         
+        public CrawlerInteractionsDlg()
+        {
+            InitializeComponent();
+        }
+
         private void InteractionsDlg_Load(object sender, System.EventArgs e)
         {
             this.lblQuestion.Focus();

@@ -8,6 +8,11 @@ namespace Renroria.Web.Crawler
 {
     public class GenericCrawler: GenericCrawlerBase
     {
+        public GenericCrawler(IWebDriver driver, CrawlerConfiguration configuration)
+            : base(driver, configuration)
+        {
+        }
+
         public override void Execute()
         {
             // The crawl root is scheme, host and port of the page the driver is on at start; links
@@ -31,11 +36,17 @@ namespace Renroria.Web.Crawler
         internal void NavigateByCrawlerControls()
         {
             // Depth-first: each successful navigation rescans the new page and recurses before the
-            // loop moves to the next control. Recursion depth grows with the navigation chain.
-            List<WebCrawlerControl> listOfControls = GetListOfCrawlerControls(this.driver.Url, this.driver.PageSource, this.driver.Title);
+            // loop moves to the next control, which is taken again from the page the list came
+            // from. Recursion depth grows with the navigation chain.
+            string url = this.driver.Url;
+            List<WebCrawlerControl> listOfControls = GetListOfCrawlerControls(url, this.driver.PageSource, this.driver.Title);
 
             foreach (WebCrawlerControl control in listOfControls)
             {
+                if (this.driver.Url != url)
+                {
+                    this.driver.Navigate().GoToUrl(url);
+                }
                 NavigateByPageControl(control);
             }
         }

@@ -29,6 +29,30 @@ namespace Renroria.Web.Crawler
         /// </summary>
         protected Dictionary<int, bool> mapOfNavigatedControls;
 
+        /// <summary>
+        /// Creates the crawler controls the configuration names; a custom control takes its
+        /// configured locator.
+        /// </summary>
+        protected GenericCrawlerBase(IWebDriver driver, CrawlerConfiguration configuration)
+        {
+            this.driver = driver;
+            this.configuration = configuration;
+            this.mapOfVisitedUrls = new Dictionary<string, bool>();
+            this.mapOfNavigatedControls = new Dictionary<int, bool>();
+            this.listOfCrawlerControls = configuration.ListOfCrawlerControls.Select(CreateCrawlerControl).ToList();
+            this.listOfRestrictedCrawlerControls = configuration.ListOfRestrictedCrawlerControls.Select(CreateCrawlerControl).ToList();
+        }
+
+        private static WebCrawlerControl CreateCrawlerControl(CrawlerConfigurationCrawlerControl configurationControl)
+        {
+            WebCrawlerControl control = WebCrawlerControl.GetInstanceOfCrawlerControl(configurationControl.Name);
+            if (control is WebCrawlerControlCustom customControl)
+            {
+                customControl.Locator = configurationControl.Locator;
+            }
+            return control;
+        }
+
         public abstract void Execute();
 
         public event OnEnrollPageHandler OnEnrollPage;

@@ -17,6 +17,12 @@ namespace Renroria.Web.Crawler
         protected CrawlerConfiguration configuration;
         protected IWebDriver driver;
 
+        public GenericCrawlerByFiles(IWebDriver driver, CrawlerConfiguration configuration)
+        {
+            this.driver = driver;
+            this.configuration = configuration;
+        }
+
         public event OnEnrollPageHandler OnEnrollPage;
         
         public event OnEnrollReferenceHandler OnEnrollReference;

@@ -10,6 +10,12 @@ namespace Renroria.Web.Crawler
         private OnEnrollPageHandler OnEnrollPageEvent;
         private OnEnrollReferenceHandler OnEnrollReferenceEvent;
 
+        public GenericCrawlerByInteractions(IWebDriver driver, CrawlerConfiguration configuration)
+        {
+            this.driver = driver;
+            this.configuration = configuration;
+        }
+
         public event OnEnrollPageHandler OnEnrollPage
         {
             add

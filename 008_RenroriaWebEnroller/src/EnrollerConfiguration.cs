@@ -9,12 +9,11 @@ namespace Renroria.Web.Enroller
     public class EnrollerConfiguration
     {
         /// <summary>
-        /// The three lists start null and nothing here creates them, so readers must allow for null
-        /// until an owner assigns them.
+        /// The three lists start empty; owners fill them in place.
         /// </summary>
-        private List<EnrollerConfigurationPaneControl> listOfPaneControls;
-        private List<EnrollerConfigurationWebControl> listOfWebControls;
-        private List<EnrollerConfigurationAlias> listOfAliases;
+        private List<EnrollerConfigurationPaneControl> listOfPaneControls = new List<EnrollerConfigurationPaneControl>();
+        private List<EnrollerConfigurationWebControl> listOfWebControls = new List<EnrollerConfigurationWebControl>();
+        private List<EnrollerConfigurationAlias> listOfAliases = new List<EnrollerConfigurationAlias>();
 
         private bool includeIdentifierTitle = true;
         private bool includeIdentifierLocation = true;
@@ -45,8 +44,7 @@ namespace Renroria.Web.Enroller
         }
 
         /// <summary>
-        /// The setter is private and no member here assigns it, so this list stays null unless it
-        /// is set from inside the class.
+        /// The setter is private, so callers fill the list in place.
         /// </summary>
         public List<EnrollerConfigurationAlias> ListOfAliases
         {

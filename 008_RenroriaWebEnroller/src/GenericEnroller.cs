@@ -15,6 +15,12 @@ namespace Renroria.Web.Enroller
 
         public event OnEnrolledPageEventHandler OnEnrolledPage;
 
+        public GenericEnroller(Renroria.Web.ObjectRepository.GenericObjectRepository objectRepository, EnrollerConfiguration configuration)
+        {
+            this.objectRepository = objectRepository;
+            this.configuration = configuration;
+        }
+
         #region IEnroller Members
 
         #region Template Methods
@@ -490,7 +496,7 @@ namespace Renroria.Web.Enroller
 
             foreach (ObjectRepositoryControl control in container.ListOfControls)
             {
-                if (control.Type != "WebLink" && control.Type != "WebButton" && control.Type != "WebTable")
+                if (!control.Type.StartsWith("WebLink") && !control.Type.StartsWith("WebButton") && !control.Type.StartsWith("WebTable"))
                 {
                     String name = control.Name;
 
@@ -507,7 +513,7 @@ namespace Renroria.Web.Enroller
 
                 foreach (ObjectRepositoryControl control in container.ListOfControls)
                 {
-                    if (control.Type != "WebLink" && control.Type != "WebButton" && control.Type != "WebTable" && control.Name == entry.Key)
+                    if (!control.Type.StartsWith("WebLink") && !control.Type.StartsWith("WebButton") && !control.Type.StartsWith("WebTable") && control.Name == entry.Key)
                     {
                         control.Name = control.Name + counter.ToString();
                         counter++;
@@ -1086,8 +1092,9 @@ namespace Renroria.Web.Enroller
             return String.Format(webControl.XPath, attributeValue);
         }
         /// <summary>
-        /// For links this is the href reduced to its local path. For tables it is the href of the
-        /// first anchor inside the table. Otherwise it is the raw href attribute or null.
+        /// For links this is the href, resolved against the page address, reduced to its local
+        /// path. For tables it is that of the first anchor inside the table. Otherwise it is the
+        /// raw href attribute or null.
         /// </summary>
         public virtual String GetControlLocation(String url, String html, HtmlNode node, EnrollerConfigurationWebControl webControl, EnrollerConfigurationPaneControl paneControl)
         {
@@ -1097,7 +1104,7 @@ namespace Renroria.Web.Enroller
 
                 if (!String.IsNullOrEmpty(href))
                 {
-                    return this.GetUniformResourceLocator(href);
+                    return this.GetUniformResourceLocator(EnrollerUtilities.GetAbsoluteUrl(url, href));
                 }
             }
             if (HtmlUtilities.IsHtmlNodeTable(node))
@@ -1110,7 +1117,7 @@ namespace Renroria.Web.Enroller
 
                     if (!String.IsNullOrEmpty(href))
                     {
-                        return this.GetUniformResourceLocator(href);
+                        return this.GetUniformResourceLocator(EnrollerUtilities.GetAbsoluteUrl(url, href));
                     }
                 }
             }

@@ -13,7 +13,7 @@ namespace Renroria.Web.ObjectRepository
     {
         #region .Properties.
         [XmlElement("Project")]
-        public ObjectRepositoryProject project { get; set; }
+        public ObjectRepositoryProject project { get; set; } = new ObjectRepositoryProject();
         #endregion
 
         #region .Methods.

@@ -20,7 +20,7 @@ namespace Renroria.Web.ObjectRepository
         private string _Image;
         private string _Location;
         private string _PageIdentifier;
-        private List<ObjectRepositoryControl> _ListOfControls;
+        private List<ObjectRepositoryControl> _ListOfControls = new List<ObjectRepositoryControl>();
 
         [XmlAttribute("name")]
         public string Name
@@ -163,7 +163,6 @@ namespace Renroria.Web.ObjectRepository
 
         public bool IsControlAdded(ObjectRepositoryControl control)
         {
-            // Throws if ListOfControls is null; nothing shown initializes it.
             return ListOfControls.Any(m => m.GetHashCode() == control.GetHashCode());
         }
 

@@ -12,7 +12,7 @@ namespace Renroria.Web.ObjectRepository
     [Serializable]
     public class ObjectRepositoryMenu : ObjectRepositoryContainer
     {
-        private List<ObjectRepositoryMenuMethod> _ListOfMenuMethods;
+        private List<ObjectRepositoryMenuMethod> _ListOfMenuMethods = new List<ObjectRepositoryMenuMethod>();
 
         [XmlArray("Methods"), XmlArrayItem("Method")]
         public List<ObjectRepositoryMenuMethod> ListOfMenuMethods
@@ -57,7 +57,6 @@ namespace Renroria.Web.ObjectRepository
 
         public bool IsMethodAdded(ObjectRepositoryMenuMethod method)
         {
-            // Throws if ListOfMenuMethods is null; nothing in this class initializes it.
             return ListOfMenuMethods.Any(m => m.GetHashCode() == method.GetHashCode());
         }
 

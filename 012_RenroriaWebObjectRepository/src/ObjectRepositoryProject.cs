@@ -11,9 +11,9 @@ namespace Renroria.Web.ObjectRepository
     [Serializable]
     public class ObjectRepositoryProject
     {
-        private List<ObjectRepositoryMenu> _ListOfMenus;
-        private List<ObjectRepositoryComponent> _ListOfComponents;
-        private List<ObjectRepositoryPage> _ListOfPages;
+        private List<ObjectRepositoryMenu> _ListOfMenus = new List<ObjectRepositoryMenu>();
+        private List<ObjectRepositoryComponent> _ListOfComponents = new List<ObjectRepositoryComponent>();
+        private List<ObjectRepositoryPage> _ListOfPages = new List<ObjectRepositoryPage>();
 
         [XmlArray("Menus"), XmlArrayItem("Menu")]
         public List<ObjectRepositoryMenu> ListOfMenus

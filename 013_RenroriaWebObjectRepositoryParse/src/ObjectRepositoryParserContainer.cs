@@ -13,7 +13,7 @@ namespace Renroria.Web.ObjectRepositoryParser
     {
         private string _name;
         private string _baseClass;
-        private List<ObjectRepositoryParserMethod> _listOfMethods;
+        private List<ObjectRepositoryParserMethod> _listOfMethods = new List<ObjectRepositoryParserMethod>();
 
         #region Properties
 
@@ -43,7 +43,7 @@ namespace Renroria.Web.ObjectRepositoryParser
 
         public bool ContainsMethod( ObjectRepositoryParserMethod method )
         {
-            return listOfMethods.Any( m => m.Equals( method ) );
+            return listOfMethods.Any( m => m.GetHashCode() == method.GetHashCode() );
         }
 
         /// <summary>

@@ -11,7 +11,7 @@ namespace Renroria.Web.ObjectRepositoryParser
         private string _name;
         private string _returnValue;
         private bool _constructor;
-        private List<ObjectRepositoryParserMethodParameter> _listOfParameters;
+        private List<ObjectRepositoryParserMethodParameter> _listOfParameters = new List<ObjectRepositoryParserMethodParameter>();
 
         #region Properties
 

@@ -56,10 +56,10 @@ namespace Renroria.Web.ObjectRepositoryParser {
 		#region Members
 
 		string _projectName;
-		List<ObjectRepositoryParserContainer> _listOfNatives;
-		List<ObjectRepositoryParserContainer> _listOfMenus;
-		List<ObjectRepositoryParserContainer> _listOfComponents;
-		List<ObjectRepositoryParserContainer> _listOfPages;
+		List<ObjectRepositoryParserContainer> _listOfNatives = new List<ObjectRepositoryParserContainer>();
+		List<ObjectRepositoryParserContainer> _listOfMenus = new List<ObjectRepositoryParserContainer>();
+		List<ObjectRepositoryParserContainer> _listOfComponents = new List<ObjectRepositoryParserContainer>();
+		List<ObjectRepositoryParserContainer> _listOfPages = new List<ObjectRepositoryParserContainer>();
 
 		#endregion
 
@@ -110,8 +110,6 @@ namespace Renroria.Web.ObjectRepositoryParser {
 				Console.Beep();
 				Console.ForegroundColor = ConsoleColor.Gray;
 				Console.WriteLine("");
-				Console.WriteLine("Press any key to continue...");
-				Console.ReadKey(true);
 			}
 		}
 

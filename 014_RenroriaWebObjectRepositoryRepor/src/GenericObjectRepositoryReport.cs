@@ -14,8 +14,6 @@ namespace Renroria.Web.ObjectRepositoryReport
     /// </summary>
     public void Execute()
     {
-      // Both configuration and objectRepository are protected fields with no setter here, so a
-      // derived class must assign them before calling this.
       if (configuration == null)
         throw new ArgumentException(string.Format("Configuration must have a value..."));
       if (string.IsNullOrEmpty(configuration.ObjectRepositoryPath))
@@ -83,6 +81,12 @@ namespace Renroria.Web.ObjectRepositoryReport
 
     protected GenericObjectRepository objectRepository = null;
     protected ObjectRepositoryReportConfiguration configuration = null;
+
+    public GenericObjectRepositoryReport(GenericObjectRepository objectRepository, ObjectRepositoryReportConfiguration configuration)
+    {
+      this.objectRepository = objectRepository;
+      this.configuration = configuration;
+    }
 
 
     /// <summary>

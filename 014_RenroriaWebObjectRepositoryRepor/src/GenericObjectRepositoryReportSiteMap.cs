@@ -133,9 +133,9 @@ namespace Renroria.Web.ObjectRepositoryReport
 
 
       {
-        // Orphan Pages is added only when fewer names were placed than there are pages. Targets
-        // that name no page still count toward that total, so some orphans can go unlisted.
-        if (mapOfUsedPages.Count < objectRepository.GetListOfPages().Count)
+        // Orphan Pages is added only when fewer pages were placed than there are pages. Only
+        // placed names that are page names count toward that total.
+        if (mapOfUsedPages.Keys.Count(objectRepository.IsPageAdded) < objectRepository.GetListOfPages().Count)
         {
           TreeNode orphanPagesNode = new TreeNode("Orphan Pages");
           rootNode.AddNode(orphanPagesNode);

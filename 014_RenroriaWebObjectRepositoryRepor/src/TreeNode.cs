@@ -7,6 +7,11 @@ namespace Renroria.Web.ObjectRepositoryReport
         string name;
         List<TreeNode> nodeList = new List<TreeNode>();
 
+        public TreeNode(string name)
+        {
+            this.name = name;
+        }
+
         public string Name
         {
             get

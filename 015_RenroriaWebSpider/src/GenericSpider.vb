@@ -26,6 +26,11 @@ Public Class GenericSpider
 
     Protected Shared spiderConfigurationFileName As String = "SpiderConfiguration.xml"
 
+    Public Sub New(spiderConfiguration As SpiderConfiguration, objectRepository As GenericObjectRepository)
+        Me.spiderConfiguration = spiderConfiguration
+        Me.objectRepository = objectRepository
+    End Sub
+
     ''' <summary>
     ''' Stages always run in this order, each gated by its own flag. The repository XML is saved
     ''' during Enrollment, before Postload merges the custom file. So merged content reaches the
@@ -102,7 +107,7 @@ Public Class GenericSpider
         End If
 
         'Object Repository
-        objectRepository.RenameMenu(source, destination)
+        objectRepository.RenamePage(source, destination)
     End Sub
 
     Protected Overridable Function CreateApplicationController() As WebApplicationController
@@ -355,11 +360,11 @@ Public Class GenericSpider
                     End If
                     ' Menu panes are yellow, component panes orange and page panes green; any
                     ' other type keeps red.
-                    If paneControls.Type = SpiderConfigurationPaneControlType.Menu Then
+                    If paneControls.Type = SpiderPaneControlType.Menu Then
                         color = "yellow"
-                    ElseIf paneControls.Type = SpiderConfigurationPaneControlType.Component Then
+                    ElseIf paneControls.Type = SpiderPaneControlType.Component Then
                         color = "orange"
-                    ElseIf paneControls.Type = SpiderConfigurationPaneControlType.Page Then
+                    ElseIf paneControls.Type = SpiderPaneControlType.Page Then
                         color = "green"
                     End If
 

@@ -11,13 +11,17 @@ Imports Renroria.Web.TestGenerator
 ''' <summary>
 ''' Holds one settings set as a single Project element. Every public property other than project
 ''' is XmlIgnore and reads or writes through project, so project is the only state that is
-''' saved, loaded or copied. The class assigns _project only through the project setter and in
-''' LoadXmlFile. Any forwarding property or list method used while project is Nothing throws
-''' NullReferenceException.
+''' saved, loaded or copied. The class assigns _project in the constructor, through the project
+''' setter and in LoadXmlFile. Any forwarding property or list method used while project is
+''' Nothing throws NullReferenceException.
 ''' </summary>
 <Serializable()>
 <XmlRoot("Configuration")>
 Public Class SpiderConfiguration
+
+    Public Sub New()
+        project = New SpiderConfigurationProject()
+    End Sub
 
     ''' <summary>
     ''' The only serialized member. Replacing it swaps the whole settings set at once, including
@@ -749,8 +753,9 @@ Public Class SpiderConfiguration
     End Function
 
     ''' <summary>
-    ''' Only project name, subproject name and the solution directory are passed on; the report
-    ''' is given the directory, not the file path from GetObjectRepositoryPath.
+    ''' Project name, subproject name and the solution directory are passed on, and every section
+    ''' is included. The report is given the directory, not the file path from
+    ''' GetObjectRepositoryPath, and is written there as ObjectRepository plus the subproject name.
     ''' </summary>
     Public Overridable Function GetObjectRepositoryReportConfiguration() As ObjectRepositoryReportConfiguration
         Dim reportConfig As ObjectRepositoryReportConfiguration = New ObjectRepositoryReportConfiguration()
@@ -759,9 +764,13 @@ Public Class SpiderConfiguration
         ' Basic Section
         ' --------------------
 
+        reportConfig.Name = "ObjectRepository"
         reportConfig.ProjectName = ProjectName
         reportConfig.SubProjectName = SubProjectName
         reportConfig.ObjectRepositoryPath = GetSolutionPath()
+        reportConfig.IncludeStatitics = True
+        reportConfig.IncludePages = True
+        reportConfig.IncludeSiteMap = True
 
         Return reportConfig
     End Function
@@ -775,10 +784,10 @@ Public Class SpiderConfiguration
 
         codeGeneratorConfig.ProjectName = ProjectName
         ' The namespace is the last segment of the code generator path. For example,
-        ' "C:\Work\Shop.Web.API" gives "Shop.Web.API". With no backslash, LastIndexOf returns
-        ' -1, so the whole string is used. A trailing backslash gives an empty namespace, and
-        ' forward slashes are not split on.
-        codeGeneratorConfig.NameSpaceRepository = GetCodeGeneratorPath().Substring(GetCodeGeneratorPath().LastIndexOf("\"c) + 1)
+        ' "C:\Work\Shop.Web.API" or "/work/Shop.Web.API" gives "Shop.Web.API". With no separator,
+        ' LastIndexOfAny returns -1, so the whole string is used. A trailing separator gives an
+        ' empty namespace.
+        codeGeneratorConfig.NameSpaceRepository = GetCodeGeneratorPath().Substring(GetCodeGeneratorPath().LastIndexOfAny({"\"c, "/"c}) + 1)
 
         ' --------------------
         ' Add Commands
@@ -817,6 +826,9 @@ Public Class SpiderConfiguration
         codeGeneratorConfig.IncludeNatives = IncludeNatives
 
         codeGeneratorConfig.OverwriteExistingFiles = OverwriteExistingFiles
+        ' The folders are created here, since the program deletes them before it generates.
+        codeGeneratorConfig.GenerateDirectories = True
+        codeGeneratorConfig.IncludeControls = True
 
         Return codeGeneratorConfig
     End Function
@@ -831,10 +843,10 @@ Public Class SpiderConfiguration
         testGeneratorConfig.ProjectName = ProjectName
         ' Derived exactly as in GetCodeGeneratorConfiguration, so the tests refer to the same
         ' repository namespace the code generator writes.
-        testGeneratorConfig.NameSpaceRepository = GetCodeGeneratorPath().Substring(GetCodeGeneratorPath().LastIndexOf("\"c) + 1)
+        testGeneratorConfig.NameSpaceRepository = GetCodeGeneratorPath().Substring(GetCodeGeneratorPath().LastIndexOfAny({"\"c, "/"c}) + 1)
         ' Same rule applied to the test path. For example, "C:\Work\Shop.Web.API.Tests" gives
         ' "Shop.Web.API.Tests".
-        testGeneratorConfig.NameSpaceTests = GetTestGeneratorPath().Substring(GetTestGeneratorPath().LastIndexOf("\"c) + 1)
+        testGeneratorConfig.NameSpaceTests = GetTestGeneratorPath().Substring(GetTestGeneratorPath().LastIndexOfAny({"\"c, "/"c}) + 1)
         testGeneratorConfig.SubProjectName = SubProjectName
         testGeneratorConfig.Url = Url
         testGeneratorConfig.Browser = Browser
@@ -870,6 +882,7 @@ Public Class SpiderConfiguration
         testGeneratorConfig.IncludeNatives = IncludeNatives
 
         testGeneratorConfig.OverwriteExistingFiles = OverwriteExistingFiles
+        testGeneratorConfig.GenerateDirectories = True
 
         Return testGeneratorConfig
     End Function
@@ -1022,6 +1035,15 @@ Public Class SpiderConfiguration
         EnableCodeGenerator = True
         EnableTestGenerator = False
 
+        ' Everything the code generator can write is written again.
+        IncludeNatives = True
+        IncludeMenus = True
+        IncludeComponents = True
+        IncludePages = True
+        IncludeModels = True
+        IncludeFillForms = True
+        OverwriteExistingFiles = True
+
     End Sub
 
     ''' <summary>
@@ -1037,6 +1059,19 @@ Public Class SpiderConfiguration
         EnablePostload = True
         EnableCodeGenerator = False
         EnableTestGenerator = True
+
+        ' Every kind of test is written again.
+        IncludeNatives = True
+        IncludeFillForms = True
+        IncludeFactories = True
+        IncludeLoginTests = True
+        IncludeMenuTests = True
+        IncludeComponentTests = True
+        IncludePageTests = True
+        IncludeNavigationTests = True
+        IncludeFillFormTests = True
+        IncludeRecordTests = True
+        OverwriteExistingFiles = True
 
     End Sub
 

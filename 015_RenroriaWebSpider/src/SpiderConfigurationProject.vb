@@ -10,8 +10,8 @@ Public Class SpiderConfigurationProject
 
 #Region "Attributes"
     ''' <summary>
-    ''' The fields carry no initial values here, so strings and lists start as Nothing and Booleans
-    ''' as False unless something else sets them.
+    ''' The fields carry no initial values here, so strings start as Nothing and Booleans as False
+    ''' unless something else sets them; the lists start empty.
     ''' </summary>
     Private xProjectName As String
     Private xSubProjectName As String
@@ -64,14 +64,14 @@ Public Class SpiderConfigurationProject
     ''' List order is kept on save and load, because items are written and read back in sequence.
     ''' Any meaning given to the order of panes, controls or links survives a round trip.
     ''' </summary>
-    Private xListOfPanes As List(Of SpiderConfigurationPaneControl)
-    Private xListOfControls As List(Of SpiderConfigurationControl)
-    Private xListOfAliases As List(Of SpiderConfigurationAlias)
-    Private xListOfCommands As List(Of SpiderConfigurationCommand)
-    Private xListOfCrawlerControls As List(Of SpiderConfigurationCrawlerControl)
-    Private xListOfRestrictedCrawlerControls As List(Of SpiderConfigurationCrawlerControl)
-    Private xListOfAdditionalLinks As List(Of String)
-    Private xListOfRestrictedLinks As List(Of String)
+    Private xListOfPanes As New List(Of SpiderConfigurationPaneControl)
+    Private xListOfControls As New List(Of SpiderConfigurationControl)
+    Private xListOfAliases As New List(Of SpiderConfigurationAlias)
+    Private xListOfCommands As New List(Of SpiderConfigurationCommand)
+    Private xListOfCrawlerControls As New List(Of SpiderConfigurationCrawlerControl)
+    Private xListOfRestrictedCrawlerControls As New List(Of SpiderConfigurationCrawlerControl)
+    Private xListOfAdditionalLinks As New List(Of String)
+    Private xListOfRestrictedLinks As New List(Of String)
 #End Region
 
 #Region "Properties"

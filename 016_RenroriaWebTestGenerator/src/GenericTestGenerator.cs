@@ -17,6 +17,12 @@ namespace Renroria.Web.TestGenerator
         protected GenericObjectRepository objectRepository;
         protected TestGeneratorConfiguration configuration;
         protected List<string> testTypes;
+
+        public GenericTestGenerator(GenericObjectRepository objectRepository, TestGeneratorConfiguration configuration)
+        {
+            this.objectRepository = objectRepository;
+            this.configuration = configuration;
+        }
         /// <summary>
         /// Checks the repository and configuration first, then optionally creates folders, then
         /// writes the files. Most save methods skip a folder that does not exist, so folder

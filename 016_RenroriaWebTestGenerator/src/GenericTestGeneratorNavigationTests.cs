@@ -19,7 +19,7 @@ namespace Renroria.Web.TestGenerator
             lines.Add(string.Format("{{"));
             // The flag is true when no navigation path can be found for the page. The category
             // helper then receives it, so such classes can be grouped apart.
-            var categorize = string.IsNullOrEmpty(GeneratorUtilities.GetPageNavigationPath(objectRepository, page));
+            var categorize = GeneratorUtilities.GetPageNavigationPath(objectRepository, page) == null;
             lines.AddRange(GenericTestGeneratorUtilities.GenerateTestsCategories(configuration, "NavigationTests", categorize));
             lines.Add(string.Format("public class {0}NavigationTests : {1}", page.Name, configuration.BaseTestFixtureName));
             lines.Add(string.Format("{{"));
@@ -71,9 +71,9 @@ namespace Renroria.Web.TestGenerator
             lines.Add(string.Format("{{"));
             var navigationPath = GeneratorUtilities.GetPageNavigationPath(objectRepository, definition);
             // If no path is found, a comment is emitted instead of an assignment. The class still
-            // compiles, but frontPage stays null at run time.
-            if (!string.IsNullOrWhiteSpace(navigationPath))
-                lines.Add(string.Format("frontPage = basePage.{0};", navigationPath));
+            // compiles, but frontPage stays null at run time. The landing page has an empty path.
+            if (navigationPath != null)
+                lines.Add(string.Format("frontPage = basePage{0};", navigationPath == "" ? "" : "." + navigationPath));
             else
                 lines.Add("//Could not find navigation path...");
             lines.Add(string.Format("}}"));
@@ -94,7 +94,7 @@ namespace Renroria.Web.TestGenerator
             if (!string.IsNullOrEmpty(control.Target)) ignore = true; //Navigation already done through control extension method...
 
             lines.Add(string.Format(""));
-            if (!ignore) lines.Add(string.Format("[Test, Ignore(\"Method may contain data destructive behaviour...\")]"));
+            if (ignore) lines.Add(string.Format("[Test, Ignore(\"Method may contain data destructive behaviour...\")]"));
             else                 lines.Add(string.Format("[Test]"));
             lines.Add(string.Format("public void Navigate_Activate{0}_Expected_To_Be_Executed_Without_Exceptions()", controlName));
             lines.Add(string.Format("{{"));

@@ -18,7 +18,7 @@ namespace Renroria.Web.TestGenerator
 			lines.AddRange(GenericTestGeneratorUtilities.GenerateTestsUsings(configuration));
 			lines.Add(string.Format("namespace {0}", configuration.NameSpaceTests));
 			lines.Add(string.Format("{{"));
-			bool noNavigationPath = string.IsNullOrEmpty(GeneratorUtilities.GetPageNavigationPath(objectRepository, page));
+			bool noNavigationPath = GeneratorUtilities.GetPageNavigationPath(objectRepository, page) == null;
 			lines.AddRange(GenericTestGeneratorUtilities.GenerateTestsCategories(configuration, "PageTests", noNavigationPath));
 			lines.Add(string.Format("public class {0}Tests : {1}", page.Name, configuration.BaseTestFixtureName));
 			lines.Add(string.Format("{{"));
@@ -61,10 +61,11 @@ namespace Renroria.Web.TestGenerator
 			lines.Add(string.Format("var basePage = loginPage.Login(userModel.UserId, userModel.Password);"));
 			string navigationPath = GeneratorUtilities.GetPageNavigationPath(objectRepository, definition);
 			// When no navigation path is found, only a comment is emitted and frontPage stays
-			// unassigned, so every test in that fixture will meet a null page.
-			if (!string.IsNullOrWhiteSpace(navigationPath))
+			// unassigned, so every test in that fixture will meet a null page. The landing page
+			// has an empty path: it is the page the login returns.
+			if (navigationPath != null)
 			{
-				lines.Add(string.Format("frontPage = basePage.{0};", navigationPath));
+				lines.Add(string.Format("frontPage = basePage{0};", navigationPath == "" ? "" : "." + navigationPath));
 			}
 			else
 			{

@@ -16,7 +16,7 @@ namespace Renroria.Web.TestGenerator
             lines.AddRange(GenericTestGeneratorUtilities.GenerateTestsUsings(configuration));
             lines.Add(string.Format("namespace {0}", configuration.NameSpaceTests));
             lines.Add(string.Format("{{"));
-            var categorize = string.IsNullOrEmpty(GeneratorUtilities.GetPageNavigationPath(objectRepository, page));
+            var categorize = GeneratorUtilities.GetPageNavigationPath(objectRepository, page) == null;
             lines.AddRange(GenericTestGeneratorUtilities.GenerateTestsCategories(configuration, "RecordTests", categorize));
             lines.Add(string.Format("public class {0}RecordTests : {1}", page.Name, configuration.BaseTestFixtureName));
             lines.Add(string.Format("{{"));
@@ -55,8 +55,8 @@ namespace Renroria.Web.TestGenerator
             lines.Add(string.Format(configuration.LoginPageName + " loginPage = new " + configuration.LoginPageName + "(Controller.Driver);"));
             lines.Add(string.Format("var basePage = loginPage.Login(userModel.UserId, userModel.Password);"));
             var navigationPath = GeneratorUtilities.GetPageNavigationPath(objectRepository, definition);
-            if (!string.IsNullOrWhiteSpace(navigationPath))
-                lines.Add(string.Format("frontPage = basePage.{0};", navigationPath));
+            if (navigationPath != null)
+                lines.Add(string.Format("frontPage = basePage{0};", navigationPath == "" ? "" : "." + navigationPath));
             else
                 lines.Add("//Could not find navigation path...");
             lines.Add(string.Format("}}"));

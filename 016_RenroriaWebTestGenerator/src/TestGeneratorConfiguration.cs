@@ -93,10 +93,9 @@ namespace Renroria.Web.TestGenerator
         public readonly string BaseComponentName = TestGenerator.TestCodeGenerator.BaseComponentName;
 
         /// <summary>
-        /// No initializer or constructor here assigns this field, so it keeps the value given when
-        /// the object is created.
+        /// The login page class the code generator writes.
         /// </summary>
-        public readonly string LoginPageName;
+        public readonly string LoginPageName = "LoginPage";
 
         /// <summary>
         /// The Url that the Repository is operating against. This is used to run Selenium Tests.

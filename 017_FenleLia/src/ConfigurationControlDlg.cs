@@ -19,6 +19,12 @@ namespace FenleLia
         private string _controlAttributes;
         private List<TextBoxPlaceholder> _placeholdersTextBoxList;
 
+        public ConfigurationControlDlg()
+        {
+            _placeholdersTextBoxList = new List<TextBoxPlaceholder>();
+            InitializeComponent();
+        }
+
         #region Properties
 
         /// <summary>

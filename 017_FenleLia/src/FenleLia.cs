@@ -34,4 +34,16 @@ namespace FenleLia
         Class,
         Results
     }
+
+    /// <summary>
+    /// Pane types of the spider configuration, as the codes SpiderConfigurationPaneControl.Type
+    /// holds: 0 menu, 1 component, 2 page, 3 ignored.
+    /// </summary>
+    internal static class ControlType
+    {
+        /// <summary>
+        /// A pane with no role of its own: plain page content.
+        /// </summary>
+        internal const int None = 2;
+    }
 }

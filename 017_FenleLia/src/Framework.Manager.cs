@@ -31,6 +31,9 @@ namespace FenleLia
             var configuration = new SpiderConfiguration();
             // ProjectName is left empty here and filled in by OnSolutionBuilder.
             configuration.ProjectName = "";
+            // Pages are named and told apart by their title and location.
+            configuration.IncludeIdentifierTitle = true;
+            configuration.IncludeIdentifierLocation = true;
             //Ignore Href control
             var ignore = new SpiderConfigurationCrawlerControl();
             // This crawler control keeps the spider from following links by their href.
@@ -43,6 +46,10 @@ namespace FenleLia
             // to it (".//").
             panel.Locator = "//body";
             panel.Type = ControlType.None;
+            // The crawler follows the links found in the pane on every page, and a page met again
+            // adds to the page already enrolled.
+            panel.Descend = true;
+            panel.Dynamic = true;
 
             configuration.AddPaneControl(panel);
             //Determine controls
@@ -164,6 +171,9 @@ namespace FenleLia
             directories.Add("MenuTests");
             directories.Add("ComponentTests");
             directories.Add("PageTests");
+            directories.Add("NavigationTests");
+            directories.Add("FillFormTests");
+            directories.Add("RecordTests");
             foreach (var directory in directories)
             {
                 // This is the same cleanup as in code generation, applied to the generated test
@@ -274,21 +284,21 @@ namespace FenleLia
             if (imageIndex == 1)
             {
                 // Solution
-                runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Run.ToString();
+                runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Project.ToString();
                 runConfiguration.TestName = "";
                 exitCode = NunitConsoleUtilities.RunNunitTest(runConfiguration);
             }
             else if (imageIndex == 2)
             {
                 //Single File
-                runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Test.ToString();
+                runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Category.ToString();
                 runConfiguration.TestName = System.IO.Path.GetFileNameWithoutExtension(filePath);
                 exitCode = NunitConsoleUtilities.RunNunitTest(runConfiguration);
             }
             else if (imageIndex == 3)
             {
                 //Single Test
-                runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.RunOnly.ToString();
+                runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Class.ToString();
                 var fileContents = ReadFile(filePath);
                 var testNamespace = NunitTestUtilities.GetLastTestNamspace(fileContents);
                 var className = NunitTestUtilities.GetTestClassName(fileContents);

@@ -239,7 +239,7 @@ namespace FenleLia
 
         internal bool IsViolatingMaximumNumberOfPageObjects(int numberOfPageObjects)
         {
-            if (numberOfPageObjects <= MaxNumberOfPageObjects)
+            if (numberOfPageObjects > MaxNumberOfPageObjects)
             {
                 return true;
             }
@@ -364,7 +364,7 @@ namespace FenleLia
             return Convert.ToBase64String(encrypted);
         }
 
-        private static string Decrypt(string encryptedString)
+        internal static string Decrypt(string encryptedString)
         {
             try
             {

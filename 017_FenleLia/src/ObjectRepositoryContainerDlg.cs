@@ -33,6 +33,18 @@ namespace FenleLia
 
         private GenericObjectRepository m_genericObjectRepository;
 
+        /// <summary>
+        /// The repository offers the targets of the controls and menu methods; the caller fills
+        /// ListOfControls and ListOfMenuMethods with the container's current entries.
+        /// </summary>
+        public ObjectRepositoryContainerDlg(GenericObjectRepository repository)
+        {
+            m_genericObjectRepository = repository;
+            ListOfControls = new List<ObjectRepositoryControl>();
+            ListOfMenuMethods = new List<ObjectRepositoryMenuMethod>();
+            InitializeComponent();
+        }
+
         public string OriginalContainerName
         {
             get
@@ -329,7 +341,7 @@ namespace FenleLia
 
                 SaveControlsView();
 
-                if (ContainerType == 5)
+                if (ContainerType == 5 || ContainerType == 2)
                 {
                     SaveMenuMethodsView();
                 }

@@ -41,6 +41,13 @@ namespace FenleLia
             internal set { mapGlobalVaribles = value; }
         }
 
+        public ScriptBuilderArgumentsDlg(Dictionary<String, String> methodArguments, Dictionary<String, String> getters)
+        {
+            MapOfMethodArguments = methodArguments;
+            MapOfVaribles = getters;
+            InitializeComponent();
+        }
+
         #region Windows Form Designer code
         /// <summary>
         /// Required designer variable.

@@ -87,6 +87,15 @@ namespace FenleLia {
             get { return listOfActionwords; }
             private set { listOfActionwords = value; }
         }
+        /// <summary>
+        /// The project lists the actionwords of the loaded page objects.
+        /// </summary>
+        public ScriptBuilderDlg(ScriptBuilderProject project) {
+            scriptBuilderProject = project;
+            textBoxPlaceholders = new List<TextBoxPlaceholder>();
+            ListOfActionwords = new List<ScriptBuilderConfigurationActionword>();
+            InitializeComponent();
+        }
         private void ScriptBuilderDlg_FormClosing(object sender, FormClosingEventArgs e) {
             if (previewDlg != null) {
                 previewDlg.Close();
@@ -109,12 +118,12 @@ namespace FenleLia {
             const int returnWidth = 0;
             listViewSteps.Columns.Add("", icoWidth, HorizontalAlignment.Center);
             listViewSteps.Columns.Add("#", idWidth, HorizontalAlignment.Center);
-            listViewSteps.Columns.Add(ColumnsId.Name.ToString(), stepWidth, HorizontalAlignment.Left);
+            listViewSteps.Columns.Add(ColumnsId.Method.ToString(), stepWidth, HorizontalAlignment.Left);
             listViewSteps.Columns.Add(ColumnsId.Page.ToString(), originWidth, HorizontalAlignment.Left);
             listViewSteps.Columns.Add(ColumnsId.ReturnValue.ToString(), returnWidth, HorizontalAlignment.Left);
             listViewActionWords.Columns.Add("", icoWidth, HorizontalAlignment.Center);
             listViewActionWords.Columns.Add("#", idWidth, HorizontalAlignment.Center);
-            listViewActionWords.Columns.Add(ColumnsId.Name.ToString(), stepWidth, HorizontalAlignment.Left);
+            listViewActionWords.Columns.Add(ColumnsId.Method.ToString(), stepWidth, HorizontalAlignment.Left);
             listViewActionWords.Columns.Add(ColumnsId.Page.ToString(), originWidth, HorizontalAlignment.Left);
             listViewActionWords.Columns.Add(ColumnsId.ReturnValue.ToString(), returnWidth, HorizontalAlignment.Left);
             // The preview window is opened modeless beside this form and closed in FormClosing.

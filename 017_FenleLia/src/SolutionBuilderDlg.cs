@@ -6,7 +6,7 @@ namespace FenleLia
 	using System.IO;
 	using System.Windows.Forms;
 
-	using SolutionBuilder.Generator;
+	using Renroria.SolutionBuilder.Generator;
 
 	public class SolutionBuilderDlg : Form
 	{
@@ -21,6 +21,12 @@ namespace FenleLia
 		SolutionBuilderConfiguration _configuration;
 
 		List<TextBoxPlaceholder> _textBoxPlaceholders;
+
+		public SolutionBuilderDlg()
+		{
+			_textBoxPlaceholders = new List<TextBoxPlaceholder>();
+			InitializeComponent();
+		}
 
 		public string Template
 		{

@@ -5,6 +5,11 @@ namespace FenleLia
 {
     public class SplashScreenDlg : System.Windows.Forms.Form
     {
+        public SplashScreenDlg()
+        {
+            InitializeComponent();
+        }
+
         private void InitializeComponent()
         {
             System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(SplashScreenDlg));

@@ -25,6 +25,11 @@ namespace FenleLia
         private UserControlListView listViewCtrlControls;
         private UserControlListView listViewCtrlMethods;
 
+        public UserControlContainerView()
+        {
+            InitializeComponent();
+        }
+
         #region Properties
 
         public string ContainerName

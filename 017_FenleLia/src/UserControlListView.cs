@@ -271,6 +271,11 @@ namespace FenleLia
 			base.Dispose(disposing);
 		}
 
+		public UserControlListView()
+		{
+			InitializeComponent();
+		}
+
 		void InitializeComponent()
 		{
 			panelCtrl = new Panel();

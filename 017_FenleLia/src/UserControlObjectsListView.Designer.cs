@@ -73,7 +73,7 @@ namespace FenleLia
             }
         }
 
-        public void UpdateListViewByRepository(Web.ObjectRepository.GenericObjectRepository objectRepository, Int32 repositoryType)
+        public void UpdateListViewByRepository(Renroria.Web.ObjectRepository.GenericObjectRepository objectRepository, Int32 repositoryType)
         {
             this.userControlListView.Visible = false;
 

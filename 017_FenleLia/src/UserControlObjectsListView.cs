@@ -4,5 +4,9 @@ namespace FenleLia
 {
     public partial class UserControlObjectsListView : UserControl
     {
+        public UserControlObjectsListView()
+        {
+            InitializeComponent();
+        }
     }
 }

@@ -11,6 +11,11 @@ namespace FenleLia
 {
     public partial class UserControlRepositoryExplorer : UserControl
     {
+        public UserControlRepositoryExplorer()
+        {
+            InitializeComponent();
+        }
+
         #region Delegates
         public delegate void OnAddTreeViewItemHandler();
         public event OnAddTreeViewItemHandler OnAddTreeViewItem;

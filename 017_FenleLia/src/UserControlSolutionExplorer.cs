@@ -384,6 +384,11 @@ namespace FenleLia
             base.Dispose(disposing);
         }
 
+        public UserControlSolutionExplorer()
+        {
+            InitializeComponent();
+        }
+
         private void InitializeComponent()
         {
             this.components = new Container();

@@ -4,5 +4,9 @@ namespace FenleLia
 {
     public partial class UserControlWebBrowser : UserControl
     {
+        public UserControlWebBrowser()
+        {
+            InitializeComponent();
+        }
     }
 }

@@ -344,11 +344,15 @@ namespace Renroria.Web.Generator.Utilities
         /// </summary>
         public static string GetPageNavigationPath(GenericObjectRepository objectRepository, ObjectRepositoryPage page)
         {
-            return GetPageNavigationPath(objectRepository, page, new List<string>());
+            return GetPageNavigationPath(objectRepository, page, new List<string>(), new HashSet<string>());
         }
 
-        private static string GetPageNavigationPath(GenericObjectRepository objectRepository, ObjectRepositoryPage page, List<string> path)
+        private static string GetPageNavigationPath(GenericObjectRepository objectRepository, ObjectRepositoryPage page, List<string> path, HashSet<string> visited)
         {
+            // A page met again on the way back is a cycle of page links with no way in.
+            if (!visited.Add(page.Name))
+                return null;
+
             // Lookup order is menu, then component, then the landing page, then another page. The
             // first three end the chain, and only the page step recurses.
             string p = GetPageNavigationPathByMenu(objectRepository, page);
@@ -372,12 +376,11 @@ namespace Renroria.Web.Generator.Utilities
             if (!string.IsNullOrEmpty(p))
             {
                 path.Add(p);
-                // The recursion continues from the first page that has a control targeting this
-                // page. A chain of pages linking in a cycle that never reaches a menu, a component
-                // or the landing page keeps recursing.
-                ObjectRepositoryPage np = (from lscr in objectRepository.GetListOfPages() where lscr.ListOfControls.Any(c => c.Target == page.Name) select lscr).FirstOrDefault();
+                // The recursion continues from the first other page that has a control targeting
+                // this page.
+                ObjectRepositoryPage np = (from lscr in objectRepository.GetListOfPages() where lscr.Name != page.Name && lscr.ListOfControls.Any(c => c.Target == page.Name) select lscr).FirstOrDefault();
                 if (np != null)
-                    return GetPageNavigationPath(objectRepository, np, path);
+                    return GetPageNavigationPath(objectRepository, np, path, visited);
             }
 
             // Returns null when no route ends at a menu, a component or the landing page.
@@ -446,9 +449,9 @@ namespace Renroria.Web.Generator.Utilities
 
         public static string GetPageNavigationPathByPage(GenericObjectRepository objectRepository, ObjectRepositoryPage definition)
         {
-            ObjectRepositoryPage page = (from p in objectRepository.GetListOfPages() where p.ListOfControls.Any(c => c.Target == definition.Name) select p).FirstOrDefault();
             // A page whose own controls target itself is not used as a route to itself.
-            if (page != null && page.Name != definition.Name)
+            ObjectRepositoryPage page = (from p in objectRepository.GetListOfPages() where p.Name != definition.Name && p.ListOfControls.Any(c => c.Target == definition.Name) select p).FirstOrDefault();
+            if (page != null)
             {
                 // First cannot fail here, because the page was chosen for having a matching
                 // control.

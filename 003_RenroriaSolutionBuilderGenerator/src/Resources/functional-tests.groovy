@@ -1,0 +1,16 @@
+pipeline {
+    agent any
+    stages {
+        stage('Build') {
+            steps {
+                bat 'nuget restore TestApp.sln'
+                bat 'msbuild TestApp.sln -p:Configuration=Debug'
+            }
+        }
+        stage('Functional Tests') {
+            steps {
+                bat 'nunit3-console TestApp.Web.API.Tests\\bin\\Debug\\TestApp.Web.API.Tests.dll --where "cat == FillFormTests || cat == RecordTests" --result=Results\\Nunitfunctional-tests.xml'
+            }
+        }
+    }
+}

@@ -1,0 +1,10 @@
+pipeline {
+    agent any
+    stages {
+        stage('Test Report') {
+            steps {
+                archiveArtifacts artifacts: 'Results/**', allowEmptyArchive: true
+            }
+        }
+    }
+}
