@@ -142,7 +142,8 @@ namespace Renroria.Web.CodeGenerator
             // For example, Helpers.cs gives Helpers.
             if (String.IsNullOrEmpty(target)) {target = file;}
             List<string> extension = GenericCodeGeneratorExtensions.GenerateExtensionClassMethod(sourceCodeLines, name, description, parameters, loggers, target);
-            SaveSourceCodeFile(null, extension, fileName);
+            // The method is written into the file it was read from.
+            SaveSourceCodeFile(null, extension, fileName, true);
         }
 
 
@@ -455,7 +456,7 @@ namespace Renroria.Web.CodeGenerator
             }
         }
 
-        internal void SaveSourceCodeFile(List<string> listOfHeaderLines, List<string> listOfCodeLines, string filename)
+        internal void SaveSourceCodeFile(List<string> listOfHeaderLines, List<string> listOfCodeLines, string filename, bool overwrite = false)
         {
             // Save file
             if (listOfCodeLines.Count > 0)
@@ -473,7 +474,7 @@ namespace Renroria.Web.CodeGenerator
                 listOfInitialLines.AddRange(GeneratorUtilities.FormatCodeFile(listOfCodeLines));
 
                 // Save file
-                GeneratorUtilities.SaveListOfLinesAsFile(filename, listOfInitialLines, configuration.OverwriteExistingFiles);
+                GeneratorUtilities.SaveListOfLinesAsFile(filename, listOfInitialLines, overwrite || configuration.OverwriteExistingFiles);
             }
         }
 

@@ -148,8 +148,10 @@ Public Function GenerateTableAsPropertiesCodeLines(dataTable As DataTable, Optio
 
             Dim r As Integer = 0
             For Each column As DataColumn In dataTable.Columns
+               ' Cells are written as given, so callers can put links, pictures and markup in them
+               ' and encode plain text themselves.
                Dim s As String = row.Item(column.ColumnName).ToString()
-               Dim encoded As String = WebUtility.HtmlEncode(s)
+               Dim encoded As String = s
 
                ' The first column is treated as the property name and shown bold. Every later
                ' column is a value and is the only kind that can be right-aligned.
@@ -242,11 +244,9 @@ Public Function GenerateTableAsGridCodeLines(dataTable As DataTable) As List(Of 
 
             For Each col As DataColumn In dataTable.Columns
                ' DBNull becomes an empty string here, so missing values give empty, left-aligned
-               ' cells.
+               ' cells. Cells are written as given, as in the properties table.
                Dim s As String = row.Item(col.ColumnName).ToString()
-               Dim encoded As String = WebUtility.HtmlEncode(s)
-               ' The check runs on the raw text, not the encoded one, so entity escaping cannot
-               ' change what counts as a number.
+               Dim encoded As String = s
                If (IsTextNumber(s)) Then
                   listOfLines.Add($"<td align='center'>{encoded}</td>")
                Else

@@ -25,10 +25,11 @@ namespace Renroria.Web.ObjectRepositoryParser {
 		/// </summary>
 		const string BASE_CLASS_NAME_REGEX_STRING = @"(?<=:\s+)(\w+)";
 		/// <summary>
-		/// The line must start with whitespace and then "public". The word directly before an
-		/// opening parenthesis is taken as the name.
+		/// The line must start with whitespace and then "public". The name is the word right after
+		/// the modifiers and the return type, directly before an opening parenthesis, so a call
+		/// inside a property body is not taken for a method.
 		/// </summary>
-		const string METHOD_NAME_REGEX_STRING = @"(?<=^ \s+ public .*)(\w+)(?=\(.*\))";
+		const string METHOD_NAME_REGEX_STRING = @"(?<=^ \s+ public \s+ ([\w<>\[\],?.]+ \s+)* )(\w+)(?=\s*\(.*\))";
 		/// <summary>
 		/// Takes the token between a preceding word and the method name. "public static string X()"
 		/// gives "string". A constructor such as "public Foo()" has no token there, so the result

@@ -117,7 +117,8 @@ namespace Renroria.Web.TestGenerator
 
             var newListOfExtensionCodeLines = GenericTestGeneratorExtensions.GenerateExtensionClassMethod(listOfExtensionCodeLines, name, description, parameters, target);
 
-            SaveSourceCodeFile(null, newListOfExtensionCodeLines, fileName);
+            // The method is written into the file it was read from.
+            SaveSourceCodeFile(null, newListOfExtensionCodeLines, fileName, true);
         }
 
         internal void SaveTestFactories(string directory)
@@ -531,7 +532,7 @@ namespace Renroria.Web.TestGenerator
         /// A null header means no header is written. The code lines are formatted before being
         /// appended after the header.
         /// </summary>
-        internal void SaveSourceCodeFile(List<string> listOfHeaderLines, List<string> listOfCodeLines, string filename)
+        internal void SaveSourceCodeFile(List<string> listOfHeaderLines, List<string> listOfCodeLines, string filename, bool overwrite = false)
         {
             // An empty code list writes nothing at all. A header is never saved on its own.
             if (listOfCodeLines.Count > 0)
@@ -540,8 +541,8 @@ namespace Renroria.Web.TestGenerator
                 if (listOfHeaderLines != null) { newListOfCodeLines.AddRange(listOfHeaderLines);}
                 newListOfCodeLines.AddRange(GeneratorUtilities.FormatCodeFile(listOfCodeLines));
                 // Whether an existing file is replaced is decided by OverwriteExistingFiles in the
-                // configuration.
-                GeneratorUtilities.SaveListOfLinesAsFile(filename, newListOfCodeLines, configuration.OverwriteExistingFiles);
+                // configuration, unless the caller asks to overwrite.
+                GeneratorUtilities.SaveListOfLinesAsFile(filename, newListOfCodeLines, overwrite || configuration.OverwriteExistingFiles);
             }
         }
 

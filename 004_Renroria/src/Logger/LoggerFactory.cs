@@ -13,7 +13,8 @@ namespace Renroria.Logger
         }
 
         /// <summary>
-        /// Writes "time LEVEL - 'page' message" to the console, which NUnit keeps as test output.
+        /// Writes "LEVEL - time 'page' message" to the console, which NUnit keeps as test output and
+        /// the test report reads back.
         /// </summary>
         private class ConsoleLogger : ILogger
         {
@@ -31,7 +32,7 @@ namespace Renroria.Logger
 
             private void Write(string level, string message)
             {
-                Console.Out.Write(string.Format("{0:HH:mm:ss.fff} {1} - '{2}' {3}\r\n", DateTime.Now, level, page, message));
+                Console.Out.Write(string.Format("{0} - {1:HH:mm:ss.fff} '{2}' {3}\r\n", level, DateTime.Now, page, message));
             }
         }
     }

@@ -81,7 +81,7 @@ namespace Renroria.Xml.NunitParser
                 if (!loadedFixtures.Add((string)fixture.Attribute("fullname")))
                     continue;
 
-                var start = ((string)fixture.Attribute("start-time") ?? runStart ?? File.GetLastWriteTimeUtc(path).ToString("u")).Split(' ');
+                var start = ((string)fixture.Attribute("start-time") ?? runStart ?? File.GetLastWriteTimeUtc(path).ToString("u")).Split(' ', 'T');
                 var suite = new TestSuite
                 {
                     Name = (string)fixture.Attribute(IncludeNameSpaces ? "fullname" : "name"),

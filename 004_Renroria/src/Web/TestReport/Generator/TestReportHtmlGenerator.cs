@@ -126,6 +126,9 @@ namespace Renroria.Web.TestReport.Generator
 
         internal static List<string> CreateStatisticsChartAsHtmlCode(int numberOfTests, int numberOfPassed, int numberOfSkipped, int numberOfInconclusive, int numberOfFailed)
         {
+            // With no tests there is nothing to show, as in the coverage chart.
+            if (numberOfTests == 0) { return new List<string>(); }
+
             float percentOfSkipped = (100.0f / numberOfTests) * numberOfSkipped;
             float percentOfInconclusive = (100.0f / numberOfTests) * numberOfInconclusive;
             float percentOfFailed = (100.0f / numberOfTests) * numberOfFailed;
@@ -254,6 +257,11 @@ namespace Renroria.Web.TestReport.Generator
 
             foreach (DataRow row in dataTable.Rows)
             {
+                // Messages are plain text, such as "Expected: <True>", so they are encoded.
+                if (dataTable.Columns.Contains(NUnitColumns.Message.ToString()))
+                {
+                    row[NUnitColumns.Message.ToString()] = WebUtility.HtmlEncode(row[NUnitColumns.Message.ToString()].ToString());
+                }
                 string value2 = row[NUnitColumns.Status.ToString()].ToString();
                 row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", value2);
             }
@@ -418,7 +426,7 @@ namespace Renroria.Web.TestReport.Generator
             table.Columns.Add("Comment");
             table.Columns.Add("Delete");
 
-            List<string> lines = value.Split(new[] { "\r\n" }, System.StringSplitOptions.RemoveEmptyEntries).ToList<string>();
+            List<string> lines = value.Replace("\r", "").Split(new[] { "\n" }, System.StringSplitOptions.RemoveEmptyEntries).ToList<string>();
             Regex mixPattern = new Regex("^(.*?)'(.*?)'(.*)$");
             Regex typePattern = new Regex(@"([A-Z]+)\s-\s");
             Regex imagePattern = new Regex(@"(\w+\.(\w+))$");
@@ -466,7 +474,10 @@ namespace Renroria.Web.TestReport.Generator
             DeleteEmptyRows(table);
 
             TestReportDataTableGenerator.DeleteUnusedDataTableColumns(table);
-            table.Columns.Remove("Type");
+            if (table.Columns.Contains("Type"))
+            {
+                table.Columns.Remove("Type");
+            }
 
             return FormatTableAsHtml(table);
         }
@@ -498,12 +509,13 @@ namespace Renroria.Web.TestReport.Generator
             foreach (DataRow row in table.Rows)
             {
                 result += "<tr>";
-                result += string.Format("<td class='steps1'>{0}</td>", row["Date"]);
+                // A column without any value was removed, so its cells are left empty.
+                result += string.Format("<td class='steps1'>{0}</td>", table.Columns.Contains("Date") ? row["Date"] : "");
                 if (IncludePageColumn)
                 {
-                    result += string.Format("<td class='steps2'>{0}</td>", row["Page"]);
+                    result += string.Format("<td class='steps2'>{0}</td>", table.Columns.Contains("Page") ? row["Page"] : "");
                 }
-                result += string.Format("<td class='steps3'>{0}</td>", row["Message"]);
+                result += string.Format("<td class='steps3'>{0}</td>", table.Columns.Contains("Message") ? row["Message"] : "");
                 if (table.Columns.Contains("Comment"))
                 {
                     result += string.Format("<td class='steps4'>{0}</td>", row["Comment"]);

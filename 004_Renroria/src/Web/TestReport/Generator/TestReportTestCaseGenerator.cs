@@ -69,8 +69,9 @@ namespace Renroria.Web.TestReport.Generator {
 			homeLink.Add(TestReportHtmlGenerator.GetFormattedHtmlLink("..\\" + TestReportTestPlanGenerator.HomePage, "[Home]"));
 			// The Back link climbs out of TestCases into the sibling TestSuites folder and targets
 			// suite.Category + ".html". It resolves only if that category is among those returned
-			// by CreateListOfCategories, because only those categories get a page written.
-			homeLink.Add(TestReportHtmlGenerator.GetFormattedHtmlLink("..\\" + TestReportTestSuiteGenerator.TestSuiteFolder + "\\" + suite.Category + ".html", "[Back]"));
+			// by CreateListOfCategories, because only those categories get a page written, under
+			// the name the page was saved with.
+			homeLink.Add(TestReportHtmlGenerator.GetFormattedHtmlLink("..\\" + TestReportTestSuiteGenerator.TestSuiteFolder + "\\" + TestReportHtmlGenerator.RemoveInvalidFileNameCharacters(suite.Category) + ".html", "[Back]"));
 
 			// Add lines for html links
 			report.AddRange(TestReportHtmlGenerator.GetFormattedHtmlLinks(homeLink));
