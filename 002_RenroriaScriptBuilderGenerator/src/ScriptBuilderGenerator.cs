@@ -168,10 +168,13 @@ namespace Renroria.ScriptBuilder.Generator
         {
             var listOfCodeLines = new List<string>();
 
-            // Each time a getter run is followed by a non-getter, a new frontPageN variable is
-            // started from the previous one, so the counter tracks the page currently in use.
+            // Each time a closed statement is followed by a non-getter, a new frontPageN variable
+            // is started from the previous one, so the counter tracks the page currently in use.
             int pageCounter = 1;
-            bool isPreviousActionwordGetter = false;
+            // The first non-getter starts the chain from basePage, whatever steps come before it.
+            bool isChainStarted = false;
+            // The last line is a page chain still open for a further "." call.
+            bool isStatementOpen = false;
 
             for (int i = 0; i < configuration.ListOfActionwords.Count; i++)
             {
@@ -197,52 +200,41 @@ namespace Renroria.ScriptBuilder.Generator
                     string actionwordName = actionword.Name;
                     string actionwordEnding = "";
 
-                    // Only the first actionword can start the chain from basePage; a non-getter
-                    // later on is either continued with "." or restarted from a previous page
-                    // below.
-                    if (i == 0 && !isActionwordGetter)
+                    // A non-getter starts the chain from basePage, continues an open chain with
+                    // "." or, after a closed statement, starts a fresh page variable from the
+                    // current one.
+                    if (!isActionwordGetter)
                     {
-                        frontPageVariable = @"var " + GetFrontPageVariable(pageCounter) + " = basePage.";
-                    }
-
-                    // Overrides the assignment above whenever any line already exists, so a
-                    // non-getter continues the previous line as a chained call.
-                    if (!isActionwordGetter && listOfCodeLines.Count > 0)
-                    {
-                        frontPageVariable = @".";
+                        if (!isChainStarted)
+                        {
+                            frontPageVariable = @"var " + GetFrontPageVariable(pageCounter) + " = basePage.";
+                        }
+                        else if (isStatementOpen)
+                        {
+                            frontPageVariable = @".";
+                        }
+                        else
+                        {
+                            listOfCodeLines.Add(@"");
+                            frontPageVariable = @"var " + GetFrontPageVariable(pageCounter + 1) + " = " + GetFrontPageVariable(pageCounter) + ".";
+                            pageCounter++;
+                        }
                     }
 
                     // A getter ends the open chain: the semicolon is appended to the last emitted
                     // line before the getter gets its own statement.
-                    if (!isPreviousActionwordGetter && isActionwordGetter && listOfCodeLines.Count > 0)
+                    if (isActionwordGetter && isStatementOpen)
                     {
                         listOfCodeLines[listOfCodeLines.Count - 1] += ";";
                         listOfCodeLines.Add(@"");
                     }
 
-                    // This runs after the "." assignment and replaces it, so a non-getter after a
-                    // getter starts a fresh page variable rather than continuing a closed
-                    // statement.
-                    if (isPreviousActionwordGetter && !isActionwordGetter)
-                    {
-                        listOfCodeLines.Add(@"");
-                        frontPageVariable = @"var " + GetFrontPageVariable(pageCounter + 1) + " = " + GetFrontPageVariable(pageCounter) + ".";
-                        pageCounter++;
-                    }
-
                     if (isActionwordGetter)
                     {
-                        if (i == 0)
-                        {
-                            // A getter Name has the form "field = Call()"; inserting the page
-                            // variable after " = " makes it read from the current page. The spaces
-                            // around "=" are required.
-                            actionwordName = actionwordName.Replace(" = ", " = basePage.");
-                        }
-                        else
-                        {
-                            actionwordName = actionwordName.Replace(" = ", " = " + GetFrontPageVariable(pageCounter) + ".");
-                        }
+                        // A getter Name has the form "field = Call()"; inserting the page
+                        // variable after " = " makes it read from the current page, basePage
+                        // until a chain has started. The spaces around "=" are required.
+                        actionwordName = actionwordName.Replace(" = ", " = " + (isChainStarted ? GetFrontPageVariable(pageCounter) : "basePage") + ".");
                     }
 
                     // A following validation is skipped in setup, so the chain must be closed
@@ -264,7 +256,8 @@ namespace Renroria.ScriptBuilder.Generator
 
                     listOfCodeLines.Add(frontPageVariable + actionwordName + actionwordEnding);
 
-                    isPreviousActionwordGetter = isActionwordGetter;
+                    isStatementOpen = !isActionwordGetter && actionwordEnding == "";
+                    isChainStarted = isChainStarted || !isActionwordGetter;
                 }
             }
 

@@ -142,9 +142,9 @@ namespace Renroria.ScriptBuilder.Generator
         }
 
         /// <summary>
-        /// Only Page, Component and Validation ids are resolved; Login, Global and Menu return an
-        /// empty dictionary. Throws when pageName matches but methodName does not, and on duplicate
-        /// parameter names.
+        /// Login and Global steps are looked up among the natives, the others among the menus,
+        /// components, pages or validations. Throws when pageName matches but methodName does not,
+        /// and on duplicate parameter names.
         /// </summary>
         public Dictionary<string, string> GetListOfMethodArguments(int methodTypeId, string pageName, string methodName)
         {
@@ -166,6 +166,31 @@ namespace Renroria.ScriptBuilder.Generator
                     
                     break;
                 
+                case (int)ActionwordTypeIds.Login:
+                case (int)ActionwordTypeIds.Global:
+
+                    if (this.objectRepository.listOfNatives.Any(n => n.Name == pageName))
+                    {
+                        ObjectRepositoryParserMethod method = this.objectRepository.listOfNatives.First(n => n.Name == pageName).listOfMethods.First(m => m.Name == methodName);
+
+                        foreach (ObjectRepositoryParserMethodParameter parameter in method.listOfParameters)
+                            properties.Add(parameter.Name, parameter.Type);
+                    }
+
+                    break;
+
+                case (int)ActionwordTypeIds.Menu:
+
+                    if (this.objectRepository.listOfMenus.Any(m => m.Name == pageName))
+                    {
+                        ObjectRepositoryParserMethod method = this.objectRepository.listOfMenus.First(m => m.Name == pageName).listOfMethods.First(m => m.Name == methodName);
+
+                        foreach (ObjectRepositoryParserMethodParameter parameter in method.listOfParameters)
+                            properties.Add(parameter.Name, parameter.Type);
+                    }
+
+                    break;
+
                 case (int)ActionwordTypeIds.Component:
                     
                     if (this.objectRepository.listOfComponents.Any(c => c.Name == pageName))

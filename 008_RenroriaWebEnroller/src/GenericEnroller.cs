@@ -788,7 +788,8 @@ namespace Renroria.Web.Enroller
         }
         /// <summary>
         /// Returns null for anchors that leave the application when external links are excluded.
-        /// Otherwise it returns the href reduced by GetUniformResourceLocator.
+        /// Otherwise it returns the href, resolved against the page address, reduced by
+        /// GetUniformResourceLocator.
         /// </summary>
         public virtual String GetMenuMethodLocation(String url, String html, HtmlNode node, ObjectRepositoryMenu repositoryMenu)
         {
@@ -810,7 +811,7 @@ namespace Renroria.Web.Enroller
                 }
             }
 
-            return this.GetUniformResourceLocator(href);
+            return this.GetUniformResourceLocator(EnrollerUtilities.GetAbsoluteUrl(url, href));
         }
 
         #endregion

@@ -163,8 +163,9 @@ namespace FenleLia
             // Verify information
             if (!IsInformationValid())
             {
-                // Clearing DialogResult keeps the dialog open. btnOK has DialogResult.OK, so
-                // without this line the form would close even though the input was rejected.
+                // Clearing DialogResult keeps the dialog open. btnOK sets DialogResult.OK only
+                // below, once the input is accepted, as Mono closes a dialog as soon as a button's
+                // DialogResult is set.
                 DialogResult = DialogResult.None;
                 foreach (TextBoxPlaceholder textBoxPlaceholder in _placeholdersTextBoxList)
                 {
@@ -192,6 +193,7 @@ namespace FenleLia
             // Fill the values and return
             ControlLocator = txtControlLocator.Text;
             ControlAttributes = txtControlAttributes.Text;
+            DialogResult = DialogResult.OK;
         }
 
         /// <summary>
@@ -423,7 +425,6 @@ namespace FenleLia
             // 
             // btnOK
             // 
-            this.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK;
             this.btnOK.Dock = System.Windows.Forms.DockStyle.Right;
             this.btnOK.Location = new System.Drawing.Point(320, 8);
             this.btnOK.Name = "btnOK";

@@ -249,9 +249,10 @@ namespace FenleLia
         {
             var project = new ScriptBuilderProject();
             project.LoadObjectRepositoryFiles(configuration.GetCodeGeneratorPath());
+            // The script starts where the login leaves the user: on the first page.
             var dlg = new ScriptBuilderDlg(project)
             {
-                LandingPage = "",
+                LandingPage = objectRepository.GetListOfPages().Select(page => page.Name).FirstOrDefault() ?? "",
                 ScreenshotPath = configuration.GetScreenshotsPath(),
                 ProjectPath = configuration.GetTestGeneratorPath()
             };

@@ -305,8 +305,8 @@ namespace FenleLia
 
 
         /// <summary>
-        /// The OK button has DialogResult.OK, so the form closes after this handler unless
-        /// DialogResult is set back to None.
+        /// The form closes with DialogResult.OK only when the name passes the check; the OK button
+        /// carries no DialogResult of its own, as Mono closes a dialog as soon as one is set.
         /// </summary>
         private void btnOK_Click(System.Object sender, EventArgs e)
         {
@@ -345,6 +345,8 @@ namespace FenleLia
                 {
                     SaveMenuMethodsView();
                 }
+
+                this.DialogResult = DialogResult.OK;
             }
         }
 
@@ -758,7 +760,6 @@ namespace FenleLia
             // 
             // btnOK
             // 
-            this.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK;
             this.btnOK.Dock = System.Windows.Forms.DockStyle.Right;
             this.btnOK.Location = new System.Drawing.Point(523, 8);
             this.btnOK.Name = "btnOK";

@@ -62,7 +62,6 @@ namespace FenleLia
             if (!FrameworkManagerUtilities.IsValidCSharpClass(txtName.Text) || string.IsNullOrWhiteSpace(cboType.Text) || string.IsNullOrWhiteSpace(txtLocator.Text))
             {
                 MessageBox.Show("The control needs a valid name, a type and a locator...", Resources.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error);
-                this.DialogResult = DialogResult.None;
                 return;
             }
 
@@ -71,6 +70,7 @@ namespace FenleLia
             ControlLocator = txtLocator.Text;
             ControlTarget = cboTarget.Text;
             Ignored = chkIgnored.Checked;
+            this.DialogResult = DialogResult.OK;
         }
 
         private void InitializeComponent()
@@ -90,7 +90,6 @@ namespace FenleLia
             this.chkIgnored.Location = new Point(100, 132);
             this.chkIgnored.Name = "chkIgnored";
             this.chkIgnored.Text = "Ignored";
-            this.btnOK.DialogResult = DialogResult.OK;
             this.btnOK.Location = new Point(290, 165);
             this.btnOK.Name = "btnOK";
             this.btnOK.Text = "OK";

@@ -45,13 +45,13 @@ namespace FenleLia
             if (!FrameworkManagerUtilities.IsValidCSharpClass(txtName.Text) || string.IsNullOrWhiteSpace(txtPath.Text))
             {
                 MessageBox.Show("The menu method needs a valid name and a path...", Resources.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error);
-                this.DialogResult = DialogResult.None;
                 return;
             }
 
             MenuMethodName = txtName.Text;
             MenuMethodPath = txtPath.Text;
             MenuMethodTarget = cboTarget.Text;
+            this.DialogResult = DialogResult.OK;
         }
 
         private void InitializeComponent()
@@ -65,7 +65,6 @@ namespace FenleLia
             AddRow("Name", this.txtName, 0);
             AddRow("Path", this.txtPath, 1);
             AddRow("Target", this.cboTarget, 2);
-            this.btnOK.DialogResult = DialogResult.OK;
             this.btnOK.Location = new Point(290, 110);
             this.btnOK.Name = "btnOK";
             this.btnOK.Text = "OK";

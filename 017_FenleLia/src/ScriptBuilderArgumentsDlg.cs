@@ -202,7 +202,6 @@ namespace FenleLia
             // 
             // bntOK
             // 
-            this.bntOK.DialogResult = System.Windows.Forms.DialogResult.OK;
             this.bntOK.Dock = System.Windows.Forms.DockStyle.Right;
             this.bntOK.Location = new System.Drawing.Point(320, 8);
             this.bntOK.Margin = new System.Windows.Forms.Padding(3, 4, 3, 4);
@@ -347,8 +346,8 @@ namespace FenleLia
         {
             if (!IsAllRequiredFieldAreEntered())
             {
-                // Setting the result to None keeps the modal dialog open, even though the OK
-                // button's own DialogResult is OK.
+                // Setting the result to None keeps the modal dialog open; the OK button carries
+                // no DialogResult of its own, as Mono closes a dialog as soon as one is set.
                 DialogResult = DialogResult.None;
                 return;
             }

@@ -226,7 +226,8 @@ namespace FenleLia {
             this.ScriptName = EnrollerUtilities.PascalCasing(txtName.Text + " Tests", true).Replace("TestsTests", "Tests");
             this.Description = txtDescription.Text.Trim();
             if (!ValidateScriptDetails()) {
-                // Stops the dialog from closing with OK, since btnOK carries DialogResult.OK.
+                // Keeps the dialog open; btnOK sets DialogResult.OK only once the details are
+                // valid, as Mono closes a dialog as soon as a button's DialogResult is set.
                 this.DialogResult = DialogResult.None;
                 foreach (TextBoxPlaceholder textBoxPlaceholder in textBoxPlaceholders) {
                     textBoxPlaceholder.Initialize();
@@ -243,6 +244,7 @@ namespace FenleLia {
                 actionwordConfiguration.ReturnValue = listItem.SubItems[4].Text;
                 this.ListOfActionwords.Add(actionwordConfiguration);
             }
+            this.DialogResult = DialogResult.OK;
         }
         /// <summary>
         /// Shows ScreenshotPath\pageName.png only when that file exists and the preview window is
@@ -688,7 +690,6 @@ namespace FenleLia {
             this.panel2.Size = new Size(668, 39);
             this.panel2.TabIndex = 1;
             // btnOK
-            this.btnOK.DialogResult = DialogResult.OK;
             this.btnOK.Dock = DockStyle.Right;
             this.btnOK.Font = new Font("Microsoft Sans Serif", 7.8f, FontStyle.Regular, GraphicsUnit.Point, 0);
             this.btnOK.Location = new Point(510, 8);

@@ -178,8 +178,9 @@ namespace FenleLia
 				}
 				else
 				{
-					// None cancels the close that the OK button's DialogResult would otherwise
-					// cause, keeping the dialog open for correction.
+					// None keeps the dialog open for correction; the OK button sets DialogResult.OK
+					// only at the end, as Mono closes a dialog as soon as a button's DialogResult
+					// is set.
 					this.DialogResult = DialogResult.None;
 
 					// Restore all placeholders
@@ -217,6 +218,8 @@ namespace FenleLia
 
 				return;
 			}
+
+			this.DialogResult = DialogResult.OK;
 		}
 
 		/// <summary>
@@ -405,7 +408,6 @@ namespace FenleLia
 			this._bottomPanel.Padding = new System.Windows.Forms.Padding(8);
 			this._bottomPanel.Size = new System.Drawing.Size(468, 38);
 			this._bottomPanel.TabIndex = 6;
-			this._okButton.DialogResult = System.Windows.Forms.DialogResult.OK;
 			this._okButton.Dock = System.Windows.Forms.DockStyle.Right;
 			this._okButton.Location = new System.Drawing.Point(304, 8);
 			this._okButton.Name = "btnOK";

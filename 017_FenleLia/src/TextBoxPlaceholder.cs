@@ -32,7 +32,8 @@ namespace FenleLia
             if (isShown)
             {
                 isShown = false;
-                textBox.Text = "";
+                if (textBox.Text == placeholder)
+                    textBox.Text = "";
                 textBox.ForeColor = foreColor;
             }
         }
