@@ -695,14 +695,12 @@ namespace FenleLia
             });
         }
 
+        /// <summary>
+        /// The file manager opens the report in the desktop browser.
+        /// </summary>
         private void TestExplorer_OnOpenTestResultsInBrowser()
         {
-            string report = testExplorer.GetSelectedNodeTag();
-            RunJob("Open", () =>
-            {
-                Process.Start(new ProcessStartInfo(report) { UseShellExecute = true });
-                return report + " opened in the browser";
-            });
+            StartHostProgram("explorer.exe", testExplorer.GetSelectedNodeTag());
         }
 
         #endregion

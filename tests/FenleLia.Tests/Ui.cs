@@ -22,10 +22,16 @@ namespace FenleLia.Tests
             // dialog whose own message loop must tick the timer again.
             timer.Tick += (sender, e) =>
             {
-                if (answers.Count == 0)
-                    return;
                 Form form = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Visible && f.Modal);
-                if (form != null && answers.Peek().Key(form))
+                if (form != null && form.GetType().Name == "MessageBoxForm" && (answers.Count == 0 || !answers.Peek().Key(form)))
+                {
+                    // A message nobody waits for is kept and closed, so a failing job does not
+                    // hang the test.
+                    Unexpected.Add(MessageText(form));
+                    form.BeginInvoke((Action)(() => Controls(form).OfType<Button>().First().PerformClick()));
+                    return;
+                }
+                if (form != null && answers.Count > 0 && answers.Peek().Key(form))
                 {
                     Action<Form> answer = answers.Dequeue().Value;
                     form.BeginInvoke((Action)(() => answer(form)));
@@ -35,6 +41,8 @@ namespace FenleLia.Tests
         }
 
         public int Pending { get { return answers.Count; } }
+
+        public List<string> Unexpected { get; } = new List<string>();
 
         /// <summary>
         /// Answers the next dialog of the type once it is the topmost modal window.
@@ -53,7 +61,7 @@ namespace FenleLia.Tests
             answers.Enqueue(new KeyValuePair<Func<Form, bool>, Action<Form>>(form => form.GetType().Name == "MessageBoxForm", form =>
             {
                 if (texts != null)
-                    texts.Add(string.Join(" ", form.GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic).Where(f => f.FieldType == typeof(string)).Select(f => f.GetValue(form))));
+                    texts.Add(MessageText(form));
                 Controls(form).OfType<Button>().First(b => b.Text.Replace("&", "") == button).PerformClick();
             }));
             return this;
@@ -63,6 +71,11 @@ namespace FenleLia.Tests
         {
             timer.Stop();
             timer.Dispose();
+        }
+
+        private static string MessageText(Form messageBox)
+        {
+            return string.Join(" ", messageBox.GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic).Where(f => f.FieldType == typeof(string)).Select(f => f.GetValue(messageBox)));
         }
 
         public static IEnumerable<Control> Controls(Control parent)
