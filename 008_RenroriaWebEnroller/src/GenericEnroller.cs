@@ -967,13 +967,13 @@ namespace Renroria.Web.Enroller
                             // normalize-space()='Text']".
                             if (!matchingIdentifierLocator.Contains('[') || index > matchingIdentifierLocator.LastIndexOf(']'))
                             {
-                                return "By.XPath(\"" + matchingIdentifierLocator + "[normalize-space()='" + identifierLocatorValue + "']\")";
+                                return "By.XPath(\"" + matchingIdentifierLocator + "[normalize-space()=" + HtmlUtilities.GetCSharpString(HtmlUtilities.GetXPathLiteral(identifierLocatorValue)) + "]\")";
                             }
                             else
                             {
                                 String s = matchingIdentifierLocator.Substring(0, matchingIdentifierLocator.LastIndexOf(']'));
 
-                                return "By.XPath(\"" + s + " and normalize-space()='" + identifierLocatorValue + "']\")";
+                                return "By.XPath(\"" + s + " and normalize-space()=" + HtmlUtilities.GetCSharpString(HtmlUtilities.GetXPathLiteral(identifierLocatorValue)) + "]\")";
                             }
                         }
                     }

@@ -128,7 +128,7 @@ namespace Renroria.Web.HtmlUtilityPack
                     while (htmlNode2 != null && htmlNode2.Attributes["id"] == null)
                         htmlNode2 = htmlNode2.ParentNode;
                     if (htmlNode2 != null)
-                        return xpath.Replace(htmlNode2.XPath, string.Format("//{0}[@id='{1}']", (object) htmlNode2.Name, (object) htmlNode2.Attributes["id"].Value));
+                        return xpath.Replace(htmlNode2.XPath, string.Format("//{0}[@id={1}]", (object) htmlNode2.Name, (object) GetXPathLiteral(htmlNode2.Attributes["id"].Value)));
                 }
             }
             return xpath;
@@ -191,7 +191,7 @@ namespace Renroria.Web.HtmlUtilityPack
         /// <summary>
         /// Produces a path relative to basePath whose last step is replaced by the node's position
         /// among all sibling nodes, text nodes included. With basePath /html/body, node
-        /// /html/body/div/p[2] and p[2] as the fifth child node, the result is /div[Node4].
+        /// /html/body/div/p[2] and p[2] as the fifth child node, the result is /div[Node0004].
         /// </summary>
         public static string GetHtmlNodeSortedXPath(HtmlNode node, string basePath)
         {
@@ -206,16 +206,13 @@ namespace Renroria.Web.HtmlUtilityPack
                     if (!str.Contains('/'))
                         break;
                     str = str.Substring(0, str.LastIndexOf('/'));
-                    str = str + "[Node" + (object) num1 + "]";
+                    str = str + "[Node" + num1.ToString("D4") + "]";
                     break;
                 }
                 ++num1;
             }
-            // Pads indexes 1 to 9 to two digits so string ordering puts [02] before [10]. Indexes
-            // from 10 up are unchanged.
-            for (int index = 1; index < 10; ++index)
-                str = str.Replace(string.Format("[{0}]", (object) index), string.Format("[0{0}]", (object) index));
-            return str;
+            // Pads every index to four digits so string ordering puts [0002] before [0010].
+            return Regex.Replace(str, @"\[(\d+)\]", match => "[" + int.Parse(match.Groups[1].Value).ToString("D4") + "]");
         }
 
         public static string GetIndexOfNodeWithTag(HtmlNode node, string tag)
@@ -280,9 +277,9 @@ namespace Renroria.Web.HtmlUtilityPack
                     // default cutoff of 50.
                     if (!string.IsNullOrEmpty(attributeValue) && HtmlUtilities.GetPercentageOfDigits(attributeValue) < HtmlUtilities.thresholdOfDigits)
                     {
-                        if (htmlDocument.DocumentNode.SelectNodes("//*[@" + str1 + "='" + attributeValue + "']")?.Count == 1)
+                        if (htmlDocument.DocumentNode.SelectNodes("//*[@" + str1 + "=" + GetXPathLiteral(attributeValue) + "]")?.Count == 1)
                             return str1;
-                        HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//*[@" + str1 + "='" + attributeValue + "']");
+                        HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//*[@" + str1 + "=" + GetXPathLiteral(attributeValue) + "]");
                         if (htmlNodeCollection != null && htmlNodeCollection.Count == 1)
                             return str1.ToUpper();
                     }
@@ -292,17 +289,16 @@ namespace Renroria.Web.HtmlUtilityPack
                     string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                     if (!string.IsNullOrEmpty(htmlNodeInnerText))
                     {
-                        // Text that makes the XPath expression invalid, such as text containing a
-                        // single quote, throws. The exception is swallowed and the next pattern is
-                        // tried.
+                        // Text that makes the XPath expression invalid throws. The exception is
+                        // swallowed and the next pattern is tried.
                         try
                         {
-                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()='" + htmlNodeInnerText + "']");
+                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(htmlNodeInnerText) + "]");
                             if (htmlNodeCollection != null && htmlNodeCollection.Count == 1)
                                 return str1;
                             // A second attempt uses the HTML-encoded text, for documents whose
                             // text nodes still hold entity forms.
-                            htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()='" + WebUtility.HtmlEncode(htmlNodeInnerText) + "']");
+                            htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(WebUtility.HtmlEncode(htmlNodeInnerText)) + "]");
                             if (htmlNodeCollection != null)
                             {
                                 if (htmlNodeCollection.Count == 1)
@@ -323,7 +319,7 @@ namespace Renroria.Web.HtmlUtilityPack
                     {
                         try
                         {
-                            if (htmlDocument.DocumentNode.SelectNodes("//" + node.Name + "[normalize-space()='" + input + "']")?.Count == 1)
+                            if (htmlDocument.DocumentNode.SelectNodes("//" + node.Name + "[normalize-space()=" + GetXPathLiteral(input) + "]")?.Count == 1)
                                 return str1;
                         }
                         catch (Exception)
@@ -338,10 +334,10 @@ namespace Renroria.Web.HtmlUtilityPack
                         string str2 = "text";
                         try
                         {
-                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()='" + htmlNodeInnerText + "']");
+                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(htmlNodeInnerText) + "]");
                             if (htmlNodeCollection != null && htmlNodeCollection.Count == 1)
                                 return str2;
-                            htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()='" + WebUtility.HtmlEncode(htmlNodeInnerText) + "']");
+                            htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(WebUtility.HtmlEncode(htmlNodeInnerText)) + "]");
                             if (htmlNodeCollection != null)
                             {
                                 if (htmlNodeCollection.Count == 1)
@@ -360,10 +356,10 @@ namespace Renroria.Web.HtmlUtilityPack
                     {
                         try
                         {
-                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[@" + str1 + "='" + attributeValue + "']");
+                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[@" + str1 + "=" + GetXPathLiteral(attributeValue) + "]");
                             if (htmlNodeCollection != null)
                             {
-                                if (htmlNodeCollection.Count >= 1)
+                                if (htmlNodeCollection.Count == 1)
                                     return str1;
                             }
                         }
@@ -379,7 +375,7 @@ namespace Renroria.Web.HtmlUtilityPack
                     {
                         try
                         {
-                            if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[.='" + htmlNodeInnerText + "']")?.Count == 1)
+                            if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[.=" + GetXPathLiteral(htmlNodeInnerText) + "]")?.Count == 1)
                                 return str1;
                         }
                         catch (Exception)
@@ -394,7 +390,7 @@ namespace Renroria.Web.HtmlUtilityPack
                     {
                         try
                         {
-                            if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[contains(., '" + htmlNodeInnerText + "')]")?.Count == 1)
+                            if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[contains(., " + GetXPathLiteral(htmlNodeInnerText) + ")]")?.Count == 1)
                                 return str1;
                         }
                         catch (Exception)
@@ -430,6 +426,27 @@ namespace Renroria.Web.HtmlUtilityPack
                 }
             }
             return (string) null;
+        }
+
+        /// <summary>
+        /// An XPath string literal for any text: single quotes around text without one, double
+        /// quotes around text without one, else a concat() of both kinds.
+        /// </summary>
+        public static string GetXPathLiteral(string value)
+        {
+            if (!value.Contains("'"))
+                return "'" + value + "'";
+            if (!value.Contains("\""))
+                return "\"" + value + "\"";
+            return "concat('" + value.Replace("'", "', \"'\", '") + "')";
+        }
+
+        /// <summary>
+        /// The text escaped for a C# string literal of the generated code.
+        /// </summary>
+        public static string GetCSharpString(string value)
+        {
+            return value.Replace("\\", "\\\\").Replace("\"", "\\\"");
         }
 
         public static int GetPercentageOfDigits(string value)
@@ -471,7 +488,7 @@ namespace Renroria.Web.HtmlUtilityPack
                     {
                         // Takes the first label whose for attribute equals the node's id. Label
                         // text with a high digit share is ignored.
-                        HtmlNode htmlNode = htmlDocument.DocumentNode.SelectSingleNode("//label[@for='" + attributeValue + "']");
+                        HtmlNode htmlNode = htmlDocument.DocumentNode.SelectSingleNode("//label[@for=" + GetXPathLiteral(attributeValue) + "]");
                         if (htmlNode != null)
                         {
                             string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(htmlNode);
@@ -496,49 +513,49 @@ namespace Renroria.Web.HtmlUtilityPack
             {
                 string attributeValue = node.GetAttributeValue(pattern, (string) null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.Id(\"{0}\")", (object) attributeValue);
+                    return string.Format("By.Id(\"{0}\")", (object) GetCSharpString(attributeValue));
             }
             else if (pattern == "name")
             {
                 string attributeValue = node.GetAttributeValue(pattern, (string) null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.Name(\"{0}\")", (object) attributeValue);
+                    return string.Format("By.Name(\"{0}\")", (object) GetCSharpString(attributeValue));
             }
             else if (pattern == "ID")
             {
                 string attributeValue = node.GetAttributeValue(pattern, (string) null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.XPath(\"{0}//{1}[@id='{2}']\")", (object) xpath, (object) node.Name, (object) attributeValue.Trim());
+                    return string.Format("By.XPath(\"{0}//{1}[@id={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(attributeValue.Trim())));
             }
             else if (pattern == "NAME")
             {
                 string attributeValue = node.GetAttributeValue(pattern, (string) null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.XPath(\"{0}//{1}[@name='{2}']\")", (object) xpath, (object) node.Name, (object) attributeValue.Trim());
+                    return string.Format("By.XPath(\"{0}//{1}[@name={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(attributeValue.Trim())));
             }
             else if (pattern == "text")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.XPath(\"{0}//{1}[normalize-space()='{2}']\")", (object) xpath, (object) node.Name, (object) htmlNodeInnerText);
+                    return string.Format("By.XPath(\"{0}//{1}[normalize-space()={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
             }
             else if (pattern == "dot")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.XPath(\"{0}//{1}[.='{2}']\")", (object) xpath, (object) node.Name, (object) htmlNodeInnerText);
+                    return string.Format("By.XPath(\"{0}//{1}[.={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
             }
             else if (pattern == "partialdot")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.XPath(\"{0}//{1}[contains(., '{2}')]\")", (object) xpath, (object) node.Name, (object) htmlNodeInnerText);
+                    return string.Format("By.XPath(\"{0}//{1}[contains(., {2})]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
             }
             else if (pattern == "linktext")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.LinkText(\"{0}\")", (object) htmlNodeInnerText.Trim());
+                    return string.Format("By.LinkText(\"{0}\")", (object) GetCSharpString(htmlNodeInnerText.Trim()));
             }
             else if (pattern == "href")
             {
@@ -548,7 +565,7 @@ namespace Renroria.Web.HtmlUtilityPack
                     // Restores "&amp;" to "&" so the generated locator matches the href as a
                     // browser reports it.
                     string str = attributeValue.Replace("&amp;", "&");
-                    return string.Format("By.XPath(\"{0}//a[@href='{1}']\")", (object) xpath, (object) str.Trim());
+                    return string.Format("By.XPath(\"{0}//a[@href={1}]\")", (object) xpath, (object) GetCSharpString(GetXPathLiteral(str.Trim())));
                 }
             }
             else
@@ -564,7 +581,7 @@ namespace Renroria.Web.HtmlUtilityPack
                 if (collection.Count > 0)
                 {
                     string str = string.Join(" and ", (IEnumerable<string>) collection);
-                    return string.Format("By.XPath(\"{0}//{1}[{2}]\")", (object) xpath, (object) node.Name, (object) str);
+                    return string.Format("By.XPath(\"{0}//{1}[{2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(str));
                 }
             }
             return (string) null;
@@ -610,25 +627,25 @@ namespace Renroria.Web.HtmlUtilityPack
             {
                 str1 = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(str1))
-                    str2 = "text()='" + str1 + "'";
+                    str2 = "text()=" + GetXPathLiteral(str1);
             }
             else if (pattern == "dot")
             {
                 str1 = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(str1))
-                    str2 = ".='" + str1 + "'";
+                    str2 = ".=" + GetXPathLiteral(str1);
             }
             else if (pattern == "partialdot")
             {
                 str1 = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(str1))
-                    str2 = "contains(., '" + str1 + "')";
+                    str2 = "contains(., " + GetXPathLiteral(str1) + ")";
             }
             else
             {
                 str1 = node.GetAttributeValue(pattern, (string) null);
                 if (!string.IsNullOrEmpty(str1))
-                    str2 = "@" + pattern + "='" + str1 + "'";
+                    str2 = "@" + pattern + "=" + GetXPathLiteral(str1);
             }
             return str2;
         }

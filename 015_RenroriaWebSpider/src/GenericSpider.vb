@@ -26,6 +26,9 @@ Public Class GenericSpider
 
     Protected Shared spiderConfigurationFileName As String = "SpiderConfiguration.xml"
 
+    ' The style each highlighted pane had before, put back by StopHighlight.
+    Private ReadOnly highlightedStyles As New Dictionary(Of IWebElement, String)
+
     Public Sub New(spiderConfiguration As SpiderConfiguration, objectRepository As GenericObjectRepository)
         Me.spiderConfiguration = spiderConfiguration
         Me.objectRepository = objectRepository
@@ -370,6 +373,7 @@ Public Class GenericSpider
 
                     ' An outline takes no layout space, so the highlight does not move page
                     ' content. The -1px offset draws it just inside the element.
+                    highlightedStyles(paneElement) = paneElement.GetAttribute("style")
                     CType(driver, IJavaScriptExecutor).ExecuteScript("arguments[0].setAttribute('style', arguments[1]);", paneElement, $"outline: {size}px {borderStyle} {color}; outline-offset: -1px;")
                 Catch
                     'Nothing
@@ -382,9 +386,17 @@ Public Class GenericSpider
         Const highlightStopDelay As Integer = 500
 
         If spiderConfiguration.EnableHighlights Then
-            ' The pause runs only when highlights are enabled. This code never removes the
-            ' outline.
+            ' The pause runs only when highlights are enabled; then each pane gets its own style
+            ' back.
             Threading.Thread.Sleep(highlightStopDelay)
+            For Each highlightedStyle As KeyValuePair(Of IWebElement, String) In highlightedStyles
+                Try
+                    CType(driver, IJavaScriptExecutor).ExecuteScript("arguments[0].setAttribute('style', arguments[1]);", highlightedStyle.Key, If(highlightedStyle.Value, ""))
+                Catch
+                    'Nothing
+                End Try
+            Next
+            highlightedStyles.Clear()
         End If
     End Sub
 End Class

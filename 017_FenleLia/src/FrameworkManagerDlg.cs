@@ -58,6 +58,7 @@ namespace FenleLia
 
         private void FrameworkManagerDlg_Load(object sender, EventArgs e)
         {
+            splitContainer.SplitterDistance = 300;
             new SplashScreenDlg().Show(this);
             UpdateExplorers();
             ShowGreetings();
@@ -834,7 +835,6 @@ namespace FenleLia
                 view.Visible = false;
                 this.splitContainer.Panel2.Controls.Add(view);
             }
-            this.splitContainer.SplitterDistance = 280;
             // 
             // pane events
             // 

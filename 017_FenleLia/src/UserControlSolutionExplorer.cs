@@ -84,7 +84,8 @@ namespace FenleLia
                     TreeNode current = this.treeViewCtrl.SelectedNode;
                     if (current != null)
                     {
-                        string value = current.Tag.ToString();
+                        // Paths are compared in Windows form, whatever separator they hold.
+                        string value = current.Tag.ToString().Replace(Path.DirectorySeparatorChar, '\\');
                         // Branch order matters: the first matching prefix wins. The models
                         // Extensions user-model file must be tested before the general models
                         // Extensions prefix, or it would enable Create Extension Method.
@@ -224,8 +225,8 @@ namespace FenleLia
             this.projectName = configuration.ProjectName;
             // Saved only after the tree is built, and skipped by the early return when there is no
             // solution path. In that case the prefixes from the previous load stay in place.
-            this.menusPath = configuration.GetCodeGeneratorPath();
-            this.modelsPath = configuration.GetTestGeneratorPath();
+            this.menusPath = configuration.GetCodeGeneratorPath().Replace(Path.DirectorySeparatorChar, '\\');
+            this.modelsPath = configuration.GetTestGeneratorPath().Replace(Path.DirectorySeparatorChar, '\\');
         }
 
         internal void SelectTreeViewControl()
@@ -321,11 +322,11 @@ namespace FenleLia
                 List<string> subDirectoryEntries = Directory.GetDirectories(directory).ToList();
                 foreach (var subDirectoryEntry in subDirectoryEntries)
                 {
-                    // EndsWith tests the whole path string, not just the folder name. A folder
-                    // like "Jobs" also ends with "obj" and is skipped.
-                    if (!subDirectoryEntry.EndsWith("bin") &&
-                        !subDirectoryEntry.EndsWith("obj") &&
-                        !subDirectoryEntry.EndsWith("Properties"))
+                    // The folder name is compared whole, so a folder like "Jobs" is listed.
+                    string folderName = Path.GetFileName(subDirectoryEntry);
+                    if (folderName != "bin" &&
+                        folderName != "obj" &&
+                        folderName != "Properties")
                     {
                         TreeNode subNode = new TreeNode(Path.GetFileName(subDirectoryEntry), 2, 2);
                         subNode.Tag = subDirectoryEntry;
