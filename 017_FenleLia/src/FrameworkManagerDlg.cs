@@ -168,7 +168,7 @@ namespace FenleLia
                 SaveSolution();
                 configuration.SetupConfigurationObjectRepositoryReport();
                 new GenericSpider(configuration, objectRepository).Execute();
-                string report = Path.Combine(configuration.GetSolutionPath(), configuration.GetObjectRepositoryName() + configuration.SubProjectName + ".html");
+                string report = Path.ChangeExtension(configuration.GetObjectRepositoryPath(), ".html");
                 ShowView(webBrowserView);
                 webBrowserView.UpdateWebBrowserByURL(report);
                 return "Repository report written to " + report;
