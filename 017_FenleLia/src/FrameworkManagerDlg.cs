@@ -428,10 +428,8 @@ namespace FenleLia
             ObjectRepositoryContainer container;
             if (folderIndex == (int)RepositoryTypes.Menus)
             {
-                var menu = new ObjectRepositoryMenu();
-                menu.ListOfMenuMethods.AddRange(dlg.ListOfMenuMethods);
-                objectRepository.AddMenu(menu);
-                container = menu;
+                container = new ObjectRepositoryMenu();
+                objectRepository.AddMenu((ObjectRepositoryMenu)container);
             }
             else if (folderIndex == (int)RepositoryTypes.Components)
             {
@@ -473,11 +471,6 @@ namespace FenleLia
                 return;
 
             WriteBack(dlg, container);
-            if (menu != null)
-            {
-                menu.ListOfMenuMethods.Clear();
-                menu.ListOfMenuMethods.AddRange(dlg.ListOfMenuMethods);
-            }
 
             if (dlg.ContainerName != dlg.OriginalContainerName)
             {
@@ -528,6 +521,12 @@ namespace FenleLia
             container.IdentifierLocator = dlg.IdentifierLocator;
             container.ListOfControls.Clear();
             container.ListOfControls.AddRange(dlg.ListOfControls);
+            var menu = container as ObjectRepositoryMenu;
+            if (menu != null)
+            {
+                menu.ListOfMenuMethods.Clear();
+                menu.ListOfMenuMethods.AddRange(dlg.ListOfMenuMethods);
+            }
         }
 
         private void AfterRepositoryChange(string selectedName)

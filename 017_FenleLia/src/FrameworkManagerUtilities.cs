@@ -1,13 +1,15 @@
 using System;
+using System.Drawing;
 using System.Linq;
 using System.Text.RegularExpressions;
+using System.Windows.Forms;
 using System.Xml.XPath;
 using Renroria.Web.Enroller;
 
 namespace FenleLia
 {
     /// <summary>
-    /// Checks of the values the dialogs take.
+    /// Checks of the values the dialogs take, and the layout of their labelled rows.
     /// </summary>
     internal static class FrameworkManagerUtilities
     {
@@ -51,6 +53,19 @@ namespace FenleLia
         {
             return (value ?? "").Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries).All(entry =>
                 attributeKeywords.Contains(entry) || entry.Split(',').All(name => Regex.IsMatch(name, @"^[A-Za-z_][\w.:-]*$")));
+        }
+
+        /// <summary>
+        /// Adds a caption and its input control as one row of a dialog; the control is named after
+        /// the caption.
+        /// </summary>
+        internal static void AddRow(Form dialog, string caption, Control control, int row)
+        {
+            dialog.Controls.Add(new Label { Text = caption, Location = new Point(15, 18 + row * 28), AutoSize = true });
+            control.Location = new Point(100, 15 + row * 28);
+            control.Size = new Size(340, 20);
+            control.Name = caption;
+            dialog.Controls.Add(control);
         }
     }
 }

@@ -83,10 +83,10 @@ namespace FenleLia
             this.btnOK = new Button();
             this.btnCancel = new Button();
             this.SuspendLayout();
-            AddRow("Name", this.txtName, 0);
-            AddRow("Type", this.cboType, 1);
-            AddRow("Locator", this.txtLocator, 2);
-            AddRow("Target", this.cboTarget, 3);
+            FrameworkManagerUtilities.AddRow(this, "Name", this.txtName, 0);
+            FrameworkManagerUtilities.AddRow(this, "Type", this.cboType, 1);
+            FrameworkManagerUtilities.AddRow(this, "Locator", this.txtLocator, 2);
+            FrameworkManagerUtilities.AddRow(this, "Target", this.cboTarget, 3);
             this.chkIgnored.Location = new Point(100, 132);
             this.chkIgnored.Name = "chkIgnored";
             this.chkIgnored.Text = "Ignored";
@@ -110,15 +110,6 @@ namespace FenleLia
             this.Text = "Edit Control";
             this.Load += new EventHandler(this.ObjectRepositoryControlDlg_Load);
             this.ResumeLayout(false);
-        }
-
-        private void AddRow(string caption, Control control, int row)
-        {
-            this.Controls.Add(new Label { Text = caption, Location = new Point(15, 18 + row * 28), AutoSize = true });
-            control.Location = new Point(100, 15 + row * 28);
-            control.Size = new Size(340, 20);
-            control.Name = caption;
-            this.Controls.Add(control);
         }
     }
 }

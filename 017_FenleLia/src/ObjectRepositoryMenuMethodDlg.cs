@@ -62,9 +62,9 @@ namespace FenleLia
             this.btnOK = new Button();
             this.btnCancel = new Button();
             this.SuspendLayout();
-            AddRow("Name", this.txtName, 0);
-            AddRow("Path", this.txtPath, 1);
-            AddRow("Target", this.cboTarget, 2);
+            FrameworkManagerUtilities.AddRow(this, "Name", this.txtName, 0);
+            FrameworkManagerUtilities.AddRow(this, "Path", this.txtPath, 1);
+            FrameworkManagerUtilities.AddRow(this, "Target", this.cboTarget, 2);
             this.btnOK.Location = new Point(290, 110);
             this.btnOK.Name = "btnOK";
             this.btnOK.Text = "OK";
@@ -85,15 +85,6 @@ namespace FenleLia
             this.Text = "Edit Menu Method";
             this.Load += new EventHandler(this.ObjectRepositoryMenuMethodDlg_Load);
             this.ResumeLayout(false);
-        }
-
-        private void AddRow(string caption, Control control, int row)
-        {
-            this.Controls.Add(new Label { Text = caption, Location = new Point(15, 18 + row * 28), AutoSize = true });
-            control.Location = new Point(100, 15 + row * 28);
-            control.Size = new Size(340, 20);
-            control.Name = caption;
-            this.Controls.Add(control);
         }
     }
 }
