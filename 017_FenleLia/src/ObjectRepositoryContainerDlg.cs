@@ -232,6 +232,7 @@ namespace FenleLia
             foreach (var control in ListOfControls)
             {
                 var listviewItem = new ListViewItem(control.Name);
+                listviewItem.Tag = control;
                 listviewItem.SubItems.Add(control.Type);
                 listviewItem.SubItems.Add(control.Locator);
                 listviewItem.SubItems.Add(control.Target);
@@ -352,7 +353,8 @@ namespace FenleLia
 
         /// <summary>
         /// Rebuilds ListOfControls from the rows, in display order. Because the list is cleared
-        /// first, rows deleted in the view also disappear from the list.
+        /// first, rows deleted in the view also disappear from the list. A row loaded from the list
+        /// keeps its control, so what the view does not show (options, maxlength...) stays.
         /// </summary>
         private void SaveControlsView()
         {
@@ -360,7 +362,7 @@ namespace FenleLia
 
             foreach (ListViewItem listviewItem in listViewCtrlControls.ListViewCtrl.Items)
             {
-                ObjectRepositoryControl control = new ObjectRepositoryControl();
+                ObjectRepositoryControl control = listviewItem.Tag as ObjectRepositoryControl ?? new ObjectRepositoryControl();
                 control.Name = listviewItem.SubItems[0].Text;
                 control.Type = listviewItem.SubItems[1].Text;
                 control.Locator = listviewItem.SubItems[2].Text;

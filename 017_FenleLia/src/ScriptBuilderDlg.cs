@@ -398,7 +398,9 @@ namespace FenleLia {
         /// </summary>
         private void listViewSteps_DrawItem(object sender, DrawListViewItemEventArgs e) {
             e.DrawDefault = true;
-            e.Item.BackColor = ((e.ItemIndex % 2) == 1) ? Color.White : Color.WhiteSmoke;
+            Color backColor = ((e.ItemIndex % 2) == 1) ? Color.White : Color.WhiteSmoke;
+            if (e.Item.BackColor != backColor)
+                e.Item.BackColor = backColor;
             return;
         }
         private void listViewSteps_DrawColumnHeader(object sender, DrawListViewColumnHeaderEventArgs e) {
@@ -406,7 +408,9 @@ namespace FenleLia {
         }
         private void listViewActionWords_DrawItem(object sender, DrawListViewItemEventArgs e) {
             e.DrawDefault = true;
-            e.Item.BackColor = ((e.ItemIndex % 2) == 1) ? Color.White : Color.WhiteSmoke;
+            Color backColor = ((e.ItemIndex % 2) == 1) ? Color.White : Color.WhiteSmoke;
+            if (e.Item.BackColor != backColor)
+                e.Item.BackColor = backColor;
             return;
         }
         private void listViewActionWords_DrawColumnHeader(object sender, DrawListViewColumnHeaderEventArgs e) {

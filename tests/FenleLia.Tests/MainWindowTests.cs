@@ -82,7 +82,11 @@ namespace FenleLia.Tests
                             Ui.Click(dlg, "btnOK");
                         });
                         Ui.Call(repositoryExplorer, "RepositoryContextMenuEdit_Click", null, EventArgs.Empty);
-                        Assert.Equal("True", (string)XDocument.Load(Path.Combine(solution, "ObjectRepository.xml")).Descendants("Control").Single(c => (string)c.Attribute("name") == "Email").Attribute("ignore"));
+                        var controls = XDocument.Load(Path.Combine(solution, "ObjectRepository.xml")).Descendants("Page").Single(p => (string)p.Attribute("name") == "ContactContactPage").Descendants("Control").ToDictionary(c => (string)c.Attribute("name"));
+                        Assert.Equal("True", (string)controls["Email"].Attribute("ignore"));
+                        // What the dialog does not show stays, on the edited row and on the others.
+                        Assert.Equal("20", (string)controls["Email"].Attribute("maxlength"));
+                        Assert.Equal("Order;Delivery", (string)controls["Topic"].Attribute("options"));
 
                         // A page with an invalid name is refused and its dialog stays open.
                         bool stillOpen = false;
