@@ -398,9 +398,7 @@ namespace FenleLia {
         /// </summary>
         private void listViewSteps_DrawItem(object sender, DrawListViewItemEventArgs e) {
             e.DrawDefault = true;
-            Color backColor = ((e.ItemIndex % 2) == 1) ? Color.White : Color.WhiteSmoke;
-            if (e.Item.BackColor != backColor)
-                e.Item.BackColor = backColor;
+            UserControlListView.SetRowBackColor(e);
             return;
         }
         private void listViewSteps_DrawColumnHeader(object sender, DrawListViewColumnHeaderEventArgs e) {
@@ -408,9 +406,7 @@ namespace FenleLia {
         }
         private void listViewActionWords_DrawItem(object sender, DrawListViewItemEventArgs e) {
             e.DrawDefault = true;
-            Color backColor = ((e.ItemIndex % 2) == 1) ? Color.White : Color.WhiteSmoke;
-            if (e.Item.BackColor != backColor)
-                e.Item.BackColor = backColor;
+            UserControlListView.SetRowBackColor(e);
             return;
         }
         private void listViewActionWords_DrawColumnHeader(object sender, DrawListViewColumnHeaderEventArgs e) {

@@ -102,7 +102,14 @@ namespace FenleLia
 			e.DrawDefault = true;
 			// Even rows get WhiteSmoke and odd rows White, so index 0 is shaded, 1 is plain, 2 is
 			// shaded.
-			// Under Mono setting the colour repaints the list, so it is set only when it changes.
+			SetRowBackColor(e);
+		}
+
+		/// <summary>
+		/// Under Mono setting the colour repaints the list, so it is set only when it changes.
+		/// </summary>
+		internal static void SetRowBackColor(DrawListViewItemEventArgs e)
+		{
 			Color backColor = (e.ItemIndex % 2 == 1) ? Color.White : Color.WhiteSmoke;
 			if (e.Item.BackColor != backColor)
 				e.Item.BackColor = backColor;
