@@ -56,13 +56,15 @@ namespace FenleLia.Utilities
             processInfo.WorkingDirectory = Path.GetDirectoryName(configuration.OutputFile);
             
             // Run Nunit and wait for finish
-            Process newProcess = Process.Start(processInfo);
-            // Blocks with no timeout; a script stuck on its pause line keeps this call waiting
-            // until a key is pressed.
-            newProcess.WaitForExit();
+            using (Process newProcess = Process.Start(processInfo))
+            {
+                // Blocks with no timeout; a script stuck on its pause line keeps this call waiting
+                // until a key is pressed.
+                newProcess.WaitForExit();
 
-            // Return exit code from Nunit
-            return newProcess.ExitCode;
+                // Return exit code from Nunit
+                return newProcess.ExitCode;
+            }
         }
 
         /// <summary>

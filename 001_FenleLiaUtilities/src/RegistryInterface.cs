@@ -22,7 +22,7 @@ namespace FenleLia.Utilities
 		{
 			if (!String.IsNullOrEmpty(name) && (value != null))
 			{
-				Registry.CurrentUser.CreateSubKey(GetRegistryPath()).SetValue(name, value);
+				using (RegistryKey registryKey = Registry.CurrentUser.CreateSubKey(GetRegistryPath())) registryKey.SetValue(name, value);
 			}
 		}
 		public void SetSetting(string name, int value)
@@ -31,21 +31,21 @@ namespace FenleLia.Utilities
 			{
 				// Numbers are stored as text, not as a registry DWORD, so the getter must parse
 				// them back.
-				Registry.CurrentUser.CreateSubKey(GetRegistryPath()).SetValue(name, String.Format("{0}", value));
+				using (RegistryKey registryKey = Registry.CurrentUser.CreateSubKey(GetRegistryPath())) registryKey.SetValue(name, String.Format("{0}", value));
 			}
 		}
 		public void SetSetting(string name, Point value)
 		{
 			if (!String.IsNullOrEmpty(name))
 			{
-				Registry.CurrentUser.CreateSubKey(GetRegistryPath()).SetValue(name, String.Format("{0}, {1}", value.X, value.Y));
+				using (RegistryKey registryKey = Registry.CurrentUser.CreateSubKey(GetRegistryPath())) registryKey.SetValue(name, String.Format("{0}, {1}", value.X, value.Y));
 			}
 		}
 		public void SetSetting(string name, Size value)
 		{
 			if (!String.IsNullOrEmpty(name))
 			{
-				Registry.CurrentUser.CreateSubKey(GetRegistryPath()).SetValue(name, String.Format("{0}, {1}", value.Width, value.Height));
+				using (RegistryKey registryKey = Registry.CurrentUser.CreateSubKey(GetRegistryPath())) registryKey.SetValue(name, String.Format("{0}, {1}", value.Width, value.Height));
 			}
 		}
 		public void SetSetting(string name, List<string> value)
@@ -54,9 +54,11 @@ namespace FenleLia.Utilities
 			// place.
 			if (!String.IsNullOrEmpty(name) && (value != null) && (value.Count > 0))
 			{
-				RegistryKey registryKey = Registry.CurrentUser.CreateSubKey(GetRegistryPath());
-				string combinedValue = String.Join(", ", value);
-				registryKey.SetValue(name, combinedValue);
+				using (RegistryKey registryKey = Registry.CurrentUser.CreateSubKey(GetRegistryPath()))
+				{
+					string combinedValue = String.Join(", ", value);
+					registryKey.SetValue(name, combinedValue);
+				}
 			}
 		}
 		

@@ -202,9 +202,9 @@ namespace FenleLia.Utilities
 				// Base".
 				foreach (Match match in Regex.Matches(richTextBox.Text, token + @" [A-Z]\w*\b"))
 				{
-					// Replace removes every occurrence of the token, not only the leading one, so
-					// a class name containing the token text gets mangled.
-					string className = (match.Value.Replace(token, "")).Trim();
+					// Only the leading token is cut off, so a name containing the token text stays
+					// whole.
+					string className = match.Value.Substring(token.Length).Trim();
 					if (!listOfKeyWords.Contains(className))
 					{
 						listOfKeyWords.Add(className);

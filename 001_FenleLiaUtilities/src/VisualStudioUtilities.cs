@@ -154,12 +154,14 @@ namespace FenleLia.Utilities
 			processStartInfo.WorkingDirectory = configuration.WorkingDirectory;
 
 			//RUN the build batch file and WAIT until complete, before continuing on...
-			Process process = Process.Start(processStartInfo);
-			// Blocks until the script ends; a failed build waits at the pause for a key press
-			// before returning.
-			process.WaitForExit();
+			using (Process process = Process.Start(processStartInfo))
+			{
+				// Blocks until the script ends; a failed build waits at the pause for a key press
+				// before returning.
+				process.WaitForExit();
 
-			return process.ExitCode;
+				return process.ExitCode;
+			}
 		}
 
 		private static void SaveVisualStudioBuildBatchFile(String batFile, String solutionFile, String configurationName)

@@ -89,7 +89,8 @@ namespace Renroria.ScriptBuilder.Generator
 
             if (!String.IsNullOrEmpty(configuration.Category))
             {
-                listOfCodeLines.Add(String.Format(@"[Category(""{0}"")]", configuration.Category));
+                // Quotes and backslashes of the typed text are escaped for the string literal.
+                listOfCodeLines.Add(String.Format(@"[Category(""{0}"")]", configuration.Category.Replace("\\", "\\\\").Replace("\"", "\\\"")));
             }
 
             if (!String.IsNullOrEmpty(configuration.Identifier))
@@ -99,7 +100,7 @@ namespace Renroria.ScriptBuilder.Generator
 
             if (!String.IsNullOrEmpty(configuration.Description))
             {
-                listOfCodeLines.Add(String.Format(@"[Description(""{0}"")]", configuration.Description));
+                listOfCodeLines.Add(String.Format(@"[Description(""{0}"")]", configuration.Description.Replace("\\", "\\\\").Replace("\"", "\\\"")));
             }
 
             return listOfCodeLines;

@@ -440,6 +440,9 @@ namespace Renroria.Web.CodeGenerator
                         numberOfCustomControls++;
                     }
                 }
+
+                // A type that no standard name prefixes is custom too, on WebControl.
+                if (!standards.Any(control.Type.StartsWith)) numberOfCustomControls++;
             }
 
             // Final value

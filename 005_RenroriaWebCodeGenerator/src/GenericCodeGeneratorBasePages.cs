@@ -184,9 +184,8 @@ namespace Renroria.Web.CodeGenerator
                         }
                         else
                         {
-                            // command.Value goes inside quotes unescaped, so a quote or backslash
-                            // in the value changes the generated source.
-                            listOfLines.Add(String.Format("{0}{1}.Enter(\"{2}\");", GeneratorUtilities.GetDefaultControlPrefix(command.Type), command.Name, command.Value));
+                            // command.Value is escaped for the string literal.
+                            listOfLines.Add(String.Format("{0}{1}.Enter(\"{2}\");", GeneratorUtilities.GetDefaultControlPrefix(command.Type), command.Name, GeneratorUtilities.GetCSharpString(command.Value)));
                         }
                         order = order + 1;
                     }

@@ -385,7 +385,9 @@ namespace Renroria.Web.CodeGenerator
             var hasMethod = false;
             foreach (ObjectRepositoryControl control in definition.ListOfControls)
             {
-                if (GeneratorUtilities.IsNavigationObject(control.Type) && !string.IsNullOrEmpty(control.Target))
+                // A control without a target gets a method too: a link returns its own page, and
+                // any other control a defaulted PageObject.
+                if (GeneratorUtilities.IsNavigationObject(control.Type))
                 {
                     // The blank line goes only between methods, never before the first one.
                     if (hasMethod) codeLines.Add(string.Format(""));

@@ -50,9 +50,9 @@ namespace Renroria.Web.Controls
             MoveToElement();
             StartHighlight();
             var selectElement = new SelectElement(Element);
-            // Substring match on the raw option text; the first option in document order wins when
-            // several contain the value.
-            var element = selectElement.Options.FirstOrDefault(s => s.Text.Contains(value));
+            // With partialText, a substring match on the raw option text, the first option in
+            // document order winning; else the exact match of Enter(value).
+            var element = selectElement.Options.FirstOrDefault(s => partialText ? s.Text.Contains(value) : NormalizeSpace(s.Text) == value);
             if (element == null)
             {
                 throw new KeyNotFoundException($"Could not find item with text = {value} in combobox.");

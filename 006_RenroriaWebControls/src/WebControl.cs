@@ -197,9 +197,12 @@ namespace Renroria.Web.Controls
             MoveToElement();
             StartHighlight();
             StopHighlight();
+            IWebElement page = Driver.FindElement(By.TagName("html"));
             ClickOnElement();
             // A click may start navigation, so the method returns only once document.readyState
-            // reports complete.
+            // reports complete. The page a click leaves still reports complete until the next one
+            // replaces it, so that is awaited first, for a second at most.
+            try { new WebDriverWait(Driver, TimeSpan.FromSeconds(1)).Until(ExpectedConditions.StalenessOf(page)); } catch (WebDriverTimeoutException) { }
             WaitForDocumentIsCompleted();
         }
 
@@ -270,7 +273,7 @@ namespace Renroria.Web.Controls
             {
                 // The Selenium timeout is rethrown as System.TimeoutException with the locator and
                 // the timeout in the message, so callers catch the System type.
-                throw new TimeoutException(string.Format("Control syncronization failed - Element locator '{0}' was expected to be clickable within {1} milliseconds...", Locator, _defaultWaitTimeout));
+                throw new TimeoutException(string.Format("Control syncronization failed - Element locator '{0}' was expected to be clickable within {1} milliseconds...", locator, _defaultWaitTimeout));
             }
         }
 
@@ -323,11 +326,11 @@ namespace Renroria.Web.Controls
         /// </summary>
         protected virtual void StartHighlight(IWebElement element)
         {
-            // Overwrites the whole inline style attribute, not just the outline. With the defaults
-            // the style becomes "outline: 2px dashed orange; outline-offset: -1px;".
+            // Sets only the outline, so the rest of the inline style stays. With the defaults the
+            // outline is "2px dashed orange" and its offset -1px.
             if (Highlight)
-                ((IJavaScriptExecutor)Driver).ExecuteScript("arguments[0].setAttribute('style', arguments[1]);", element,
-                                                string.Format("outline: {0}px {1} {2}; outline-offset: -1px;", HighlightWidth, HighlightStyle, HighlightColor));
+                ((IJavaScriptExecutor)Driver).ExecuteScript("arguments[0].style.outline = arguments[1]; arguments[0].style.outlineOffset = '-1px';", element,
+                                                string.Format("{0}px {1} {2}", HighlightWidth, HighlightStyle, HighlightColor));
         }
 
         /// <summary>
@@ -349,9 +352,8 @@ namespace Renroria.Web.Controls
                 // The thread blocks here so the outline stays visible for HighlightTimeOut
                 // milliseconds (250 by default) before it is cleared.
                 Thread.Sleep(HighlightTimeOut);
-                // Sets style to empty. This also removes any inline style the element had before
-                // it was highlighted.
-                js.ExecuteScript("arguments[0].setAttribute('style', arguments[1]);", element, "");
+                // Clears the outline only; the element's own inline style stays.
+                js.ExecuteScript("arguments[0].style.outline = ''; arguments[0].style.outlineOffset = '';", element);
             }
         }
 

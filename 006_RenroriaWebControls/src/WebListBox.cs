@@ -40,8 +40,8 @@ namespace Renroria.Web.Controls
         }
 
         /// <summary>
-        /// The partialText flag is never read. This overload always matches any option whose raw
-        /// text contains the value, which is case-sensitive and not normalized.
+        /// With partialText, matches any option whose raw text contains the value, which is
+        /// case-sensitive and not normalized; else the exact match of Enter(value).
         /// </summary>
         public override void Enter(string value, bool partialText)
         {
@@ -52,7 +52,7 @@ namespace Renroria.Web.Controls
                 StartHighlight();
                 var select = new OpenQA.Selenium.Support.UI.SelectElement(Element);
                 select.DeselectAll();
-                var e = select.Options.FirstOrDefault(s => s.Text.Contains(value));
+                var e = select.Options.FirstOrDefault(s => partialText ? s.Text.Contains(value) : NormalizeSpace(s.Text) == value);
                 if (e == null)
                 {
                     throw new KeyNotFoundException("Could not find item with text = " + value + " in listbox.");

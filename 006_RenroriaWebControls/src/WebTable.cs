@@ -322,9 +322,8 @@ namespace Renroria.Web.Controls
             {
                 // Row and column are spliced straight into XPath positional predicates, so both
                 // are 1 based. The descendant axis means nested tables inside the tbody can also
-                // match. If the tbody is missing, tbodyElement is null and this call throws rather
-                // than returning null.
-                var record = tbodyElement.FindElement(By.XPath($".//tr[{row}]//td[{column}]"));
+                // match. If the tbody is missing, tbodyElement is null and so is the record.
+                var record = tbodyElement?.FindElement(By.XPath($".//tr[{row}]//td[{column}]"));
                 return record;
             }
             catch (NoSuchElementException ex)
@@ -365,14 +364,14 @@ namespace Renroria.Web.Controls
                 // the cell side only; the value is compared as given.
                 if (valueCol != -1)
                 {
-                    return tbodyElement
+                    return tbodyElement?
                         .FindElement(By.XPath($".//tr[child::td[{keyCol}][normalize-space()={ToXPathLiteral(value)}]]"))
                         .FindElement(By.XPath($".//td[{valueCol}]"));
                 }
                 else
                 {
                     return
-                         tbodyElement.FindElement(By.XPath($".//td[{keyCol}][normalize-space()={ToXPathLiteral(value)}]"));
+                         tbodyElement?.FindElement(By.XPath($".//td[{keyCol}][normalize-space()={ToXPathLiteral(value)}]"));
                 }
 
             }

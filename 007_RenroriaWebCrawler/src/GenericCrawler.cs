@@ -231,7 +231,8 @@ namespace Renroria.Web.Crawler
                 }
                 else
                 {
-                    if (url.ToLower().StartsWith(applicationUrl.ToLower()))
+                    // The host and port must match, not merely begin the same.
+                    if ((url.ToLower() + "/").StartsWith(applicationUrl.ToLower().TrimEnd('/') + "/"))
                     {
                         return true;
                     }

@@ -55,7 +55,7 @@ namespace Renroria.Web.Crawler
         {
             // Url and html are always passed as null here, so subscribers must read the current
             // page from the driver.
-            this.OnEnrollPageEvent(this.driver, null, null);
+            this.OnEnrollPageEvent?.Invoke(this.driver, null, null);
         }
     }
 }

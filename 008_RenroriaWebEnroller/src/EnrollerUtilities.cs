@@ -220,7 +220,7 @@ namespace Renroria.Web.Enroller
             {
                 // Takes the predicate of the last step, only when the locator ends with "]\")", as
                 // in By.XPath("//div[@id='x']").
-                return Regex.Match(locator, @"(?<=\/{1,2}[\w+\*]\[)(.+)(?=\]\""\)$)", RegexOptions.RightToLeft).Value;
+                return Regex.Match(locator, @"(?<=\/{1,2}(?:\w+|\*)\[)(.+)(?=\]\""\)$)", RegexOptions.RightToLeft).Value;
             }
             return null;
         }
@@ -258,8 +258,9 @@ namespace Renroria.Web.Enroller
                 return false;
             }
 
-            // Check that the end point is within the specified application
-            if (url.ToLower().StartsWith(applicationUrl.ToLower()))
+            // Check that the end point is within the specified application: its host and port,
+            // not a host whose name merely begins the same
+            if ((url.ToLower() + "/").StartsWith(applicationUrl.ToLower().TrimEnd('/') + "/"))
             {
                 return true;
             }

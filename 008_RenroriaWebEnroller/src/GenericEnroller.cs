@@ -965,7 +965,7 @@ namespace Renroria.Web.Enroller
                             // ends in a predicate, the text test is merged into it:
                             // "//h1[@class='t']" gives "//h1[@class='t' and
                             // normalize-space()='Text']".
-                            if (!matchingIdentifierLocator.Contains('[') || index > matchingIdentifierLocator.LastIndexOf(']'))
+                            if (!matchingIdentifierLocator.Contains('[') || matchingIdentifierLocator.LastIndexOf('/') > matchingIdentifierLocator.LastIndexOf(']'))
                             {
                                 return "By.XPath(\"" + matchingIdentifierLocator + "[normalize-space()=" + HtmlUtilities.GetCSharpString(HtmlUtilities.GetXPathLiteral(identifierLocatorValue)) + "]\")";
                             }

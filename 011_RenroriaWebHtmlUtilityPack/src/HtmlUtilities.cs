@@ -598,7 +598,7 @@ namespace Renroria.Web.HtmlUtilityPack
             foreach (string str in lower.Split(chArray, StringSplitOptions.RemoveEmptyEntries))
             {
                 string text;
-                if (str == "text" || str == "dot" || str == "partialdot")
+                if (str == "text" || str == "linktext" || str == "dot" || str == "partialdot")
                 {
                     text = HtmlUtilities.GetHtmlNodeInnerText(node);
                 }

@@ -237,10 +237,13 @@ namespace Renroria.Web.ObjectRepository
             if (Directory.Exists(Path.GetDirectoryName(fileName)) == false) throw new DirectoryNotFoundException("Directory '" + Path.GetDirectoryName(fileName) + "' must exist...");
 
             XmlSerializer serializer = new XmlSerializer(typeof(GenericObjectRepository));
-            // StreamWriter overwrites any existing file at this path.
-            TextWriter textWriter = new StreamWriter(fileName);
-            serializer.Serialize(textWriter, this);
-            textWriter.Close();
+            // StreamWriter overwrites any existing file at this path; it is closed even when
+            // serializing fails.
+            using (TextWriter textWriter = new StreamWriter(fileName))
+            {
+                serializer.Serialize(textWriter, this);
+                textWriter.Close();
+            }
         }
         public void LoadXmlFile(string filename)
         {
@@ -250,13 +253,16 @@ namespace Renroria.Web.ObjectRepository
             XmlSerializer serializer = new XmlSerializer(typeof(GenericObjectRepository));
             // Opened read-only with FileShare.Read, so other readers can open the file at the same
             // time.
-            FileStream fs = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read);
-            // Only project is copied from the loaded document. The loaded graph is taken over as
-            // it is, with no checks.
-            GenericObjectRepository or = (GenericObjectRepository)serializer.Deserialize(fs);
+            // The stream is closed even when the document does not deserialize.
+            using (FileStream fs = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read))
+            {
+                // Only project is copied from the loaded document. The loaded graph is taken over
+                // as it is, with no checks.
+                GenericObjectRepository or = (GenericObjectRepository)serializer.Deserialize(fs);
 
-            project = or.project;
-            fs.Close();
+                project = or.project;
+                fs.Close();
+            }
         }
         #endregion
 

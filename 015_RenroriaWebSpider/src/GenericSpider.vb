@@ -280,9 +280,13 @@ Public Class GenericSpider
             Dim crawler As ICrawler = CreateCrawler(applicationController.Driver)
             AddHandler crawler.OnEnrollPage, AddressOf Me.OnEnrollPage
             AddHandler crawler.OnEnrollReference, AddressOf Me.OnEnrollReference
-            Initialize(applicationController.Driver)
-            crawler.Execute()
-            applicationController.Stop(5000)
+            ' The browser is stopped even when the crawl fails.
+            Try
+                Initialize(applicationController.Driver)
+                crawler.Execute()
+            Finally
+                applicationController.Stop(5000)
+            End Try
         End If
     End Sub
 

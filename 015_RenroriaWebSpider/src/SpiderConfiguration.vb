@@ -1094,16 +1094,20 @@ Public Class SpiderConfiguration
     ''' </summary>
     Public Sub LoadXmlFile(filename As String)
         Dim serializer As XmlSerializer = New XmlSerializer(GetType(SpiderConfiguration))
-        Dim inputStream As FileStream = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
-        Dim settings As XmlReaderSettings = New XmlReaderSettings()
-        ' A document with a DTD raises XmlException instead of being processed, and with no
-        ' resolver nothing outside the file is fetched while reading.
-        settings.DtdProcessing = DtdProcessing.Prohibit
-        settings.XmlResolver = Nothing
-        Dim configurations As SpiderConfiguration = DirectCast(serializer.Deserialize(XmlReader.Create(inputStream, settings)), SpiderConfiguration)
-        ' Assigned before the stream is closed; the loaded instance itself is dropped.
-        project = configurations.project
-        inputStream.Close()
+        ' The stream and the reader are closed even when the file does not deserialize.
+        Using inputStream As FileStream = New FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Dim settings As XmlReaderSettings = New XmlReaderSettings()
+            ' A document with a DTD raises XmlException instead of being processed, and with no
+            ' resolver nothing outside the file is fetched while reading.
+            settings.DtdProcessing = DtdProcessing.Prohibit
+            settings.XmlResolver = Nothing
+            Using reader As XmlReader = XmlReader.Create(inputStream, settings)
+                Dim configurations As SpiderConfiguration = DirectCast(serializer.Deserialize(reader), SpiderConfiguration)
+                ' Assigned before the stream is closed; the loaded instance itself is dropped.
+                project = configurations.project
+            End Using
+            inputStream.Close()
+        End Using
     End Sub
 
 End Class

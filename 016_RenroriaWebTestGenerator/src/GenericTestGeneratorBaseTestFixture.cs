@@ -61,9 +61,7 @@ namespace Renroria.Web.TestGenerator
             // configuration class, can sit beside it.
             lines.Add($"public partial class " + configuration.BaseTestFixtureName);
             lines.Add($"{{");
-            // The generated logger names BaseTestFixture directly, so the output only compiles if
-            // BaseTestFixtureName matches that name or another type with that name exists.
-            lines.Add($"protected static ILogger logger = LoggerFactory.Create(typeof(BaseTestFixture));");
+            lines.Add($"protected static ILogger logger = LoggerFactory.Create(typeof(" + configuration.BaseTestFixtureName + "));");
             lines.Add($"");
             lines.Add($"public WebApplicationController Controller {{ get; private set; }}");
             lines.Add($"");

@@ -80,11 +80,11 @@ namespace Renroria.Web.TestGenerator
 
 			if (includeData)
 			{
-				// A recorded default wins over random data and is quoted as given, so a default
-				// holding a quote or backslash ends up verbatim inside the emitted string literal.
+				// A recorded default wins over random data and is escaped for the emitted string
+				// literal.
 				if (!string.IsNullOrEmpty(control.Default))
 				{
-					return string.Format("data.{0} = \"{1}\";", control.Name, control.Default);
+					return string.Format("data.{0} = \"{1}\";", control.Name, GeneratorUtilities.GetCSharpString(control.Default));
 				}
 
 				// Random text is 6 characters unless Maxlength is set, and is capped at 10; for
@@ -203,10 +203,9 @@ namespace Renroria.Web.TestGenerator
 			{
 				lines.Add(string.Format("{0}{1}UserModel data = new {0}{1}UserModel();", configuration.ProjectName, configuration.SubProjectName));
 			}
-			// UserId and Password are written into the generated source as plain string literals
-			// without escaping.
-			lines.Add(string.Format("data.UserId = \"{0}\";", configuration.UserId));
-			lines.Add(string.Format("data.Password = \"{0}\";", configuration.Password));
+			// UserId and Password are escaped for the string literals of the generated source.
+			lines.Add(string.Format("data.UserId = \"{0}\";", GeneratorUtilities.GetCSharpString(configuration.UserId)));
+			lines.Add(string.Format("data.Password = \"{0}\";", GeneratorUtilities.GetCSharpString(configuration.Password)));
 			lines.Add(string.Format(""));
 			lines.Add(string.Format("return data;"));
 			lines.Add(string.Format("}}"));

@@ -264,17 +264,19 @@ namespace FenleLia
 
 		void _browseButton_Click(object sender, EventArgs e)
 		{
-			OpenFileDialog fileDialog = new OpenFileDialog();
-			// An open-file dialog is used as a folder picker: names are not validated and the file
-			// need not exist, so only the folder part of FileName is kept.
-			fileDialog.ValidateNames = false;
-			fileDialog.CheckFileExists = false;
-			fileDialog.CheckPathExists = true;
-			fileDialog.FileName = "Folder Selection";
-
-			if (fileDialog.ShowDialog() == DialogResult.OK)
+			using (OpenFileDialog fileDialog = new OpenFileDialog())
 			{
-				_solutionDirectoryTextBox.Text = Path.GetDirectoryName(fileDialog.FileName);
+				// An open-file dialog is used as a folder picker: names are not validated and the
+				// file need not exist, so only the folder part of FileName is kept.
+				fileDialog.ValidateNames = false;
+				fileDialog.CheckFileExists = false;
+				fileDialog.CheckPathExists = true;
+				fileDialog.FileName = "Folder Selection";
+
+				if (fileDialog.ShowDialog() == DialogResult.OK)
+				{
+					_solutionDirectoryTextBox.Text = Path.GetDirectoryName(fileDialog.FileName);
+				}
 			}
 		}
 

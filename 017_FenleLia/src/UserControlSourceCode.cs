@@ -22,17 +22,22 @@ namespace FenleLia
             // are not drawn one by one.
             richTextBoxSourceCode.Hide();
 
-            // PlainText load. Coloring comes only from the formatter, and any load error goes
-            // straight to the caller.
-            richTextBoxSourceCode.LoadFile(filePath, RichTextBoxStreamType.PlainText);
-            RichTextBoxFormatter.FormatAsCSharpSourceCode(richTextBoxSourceCode);
+            try
+            {
+                // PlainText load. Coloring comes only from the formatter, and any load error goes
+                // to the caller once the view is shown again.
+                richTextBoxSourceCode.LoadFile(filePath, RichTextBoxStreamType.PlainText);
+                RichTextBoxFormatter.FormatAsCSharpSourceCode(richTextBoxSourceCode);
 
-            // Moves the caret back to the start, so the view opens at the top of the file after
-            // formatting changed the selection.
-            richTextBoxSourceCode.SelectionStart = 0;
-            richTextBoxSourceCode.ScrollToCaret();
-
-            richTextBoxSourceCode.Show();
+                // Moves the caret back to the start, so the view opens at the top of the file
+                // after formatting changed the selection.
+                richTextBoxSourceCode.SelectionStart = 0;
+                richTextBoxSourceCode.ScrollToCaret();
+            }
+            finally
+            {
+                richTextBoxSourceCode.Show();
+            }
         }
 
         #endregion

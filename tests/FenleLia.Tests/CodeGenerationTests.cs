@@ -24,7 +24,10 @@ namespace FenleLia.Tests
         public void CodeGenerationWritesThePageObjectsIntoTheApiProject()
         {
             var configuration = CreateSolution();
+            configuration.AddCommand(new SpiderConfigurationCommand { Name = "Remark", Locator = "//textarea", Type = "WebTextBox", Value = "Say \"hi\"" });
             var repository = ObjectRepositoryTests.CreateShop();
+            repository.GetComponent("Footer").AddControl(new ObjectRepositoryControl { Name = "Map", Type = "MapView", Locator = "By.Id(\"map\")" });
+            repository.GetPage("ContactPage").AddControl(new ObjectRepositoryControl { Name = "Reset", Type = "WebButton", Locator = "By.Id(\"reset\")" });
 
             FrameworkManagerProject.OnCodeGeneration(configuration, repository);
             FrameworkManagerProject.OnCodeGeneration(configuration, repository);
@@ -35,6 +38,9 @@ namespace FenleLia.Tests
             Assert.Contains("public partial class BaseMenu : PageObject", File.ReadAllText(Path.Combine(api, "BaseMenu.cs")));
             Assert.Contains("public HomePage Login(string userId, string password)", File.ReadAllText(Path.Combine(api, "LoginPage.cs")));
             Assert.Contains("public ContactPage ActivateLinkContact()", File.ReadAllText(Path.Combine(api, "Menus", "MainMenu.cs")));
+            Assert.Contains("txtRemark.Enter(\"Say \\\"hi\\\"\");", File.ReadAllText(Path.Combine(api, "LoginPage.cs")));
+            Assert.Contains("public PageObject ActivateButtonReset()", File.ReadAllText(Path.Combine(api, "Pages", "ContactPage.cs")));
+            Assert.Contains("public class MapView : WebControl", File.ReadAllText(Path.Combine(api, "Controls", "MapView.cs")));
             string project = File.ReadAllText(Path.Combine(api, "Shop.Web.API.csproj"));
             Assert.Contains("<Compile Include=\"Pages/ContactPage.cs\" />", project);
             Assert.Equal(1, project.Split(new[] { "Pages/ContactPage.cs" }, System.StringSplitOptions.None).Length - 1);
@@ -43,14 +49,18 @@ namespace FenleLia.Tests
         [Fact]
         public void TestGenerationWritesEveryKindOfTestIntoTheTestsProject()
         {
-            var configuration = CreateSolution();
+            var configuration = CreateSolution(userId: "ann \"a\"", password: "C:\\key");
             var repository = ObjectRepositoryTests.CreateShop();
+            repository.GetPage("ContactPage").ListOfControls.Single(c => c.Name == "Email").Default = "\"ann\"@shop";
 
             FrameworkManagerProject.OnTestGeneration(configuration, repository);
 
             string tests = configuration.GetTestGeneratorPath();
             foreach (string file in new[] { "BaseTestFixture.cs", "BaseTestFixtureConfiguration.cs", "Factories/ContactPageFactory.cs", "LoginTests/LoginTests.cs", "MenuTests/MainMenuTests.cs", "ComponentTests/FooterTests.cs", "PageTests/ContactPageTests.cs", "NavigationTests/ContactPageNavigationTests.cs", "FillFormTests/ContactPageFillFormTests.cs", "RecordTests/ProductsPageRecordTests.cs" })
                 Assert.True(File.Exists(Path.Combine(tests, file)), file);
+            Assert.Contains("data.Email = \"\\\"ann\\\"@shop\";", File.ReadAllText(Path.Combine(tests, "Extensions", "ContactPageFactory.cs")));
+            Assert.Contains("data.UserId = \"ann \\\"a\\\"\";", File.ReadAllText(Path.Combine(tests, "ShopUserModelFactory.cs")));
+            Assert.Contains("data.Password = \"C:\\\\key\";", File.ReadAllText(Path.Combine(tests, "ShopUserModelFactory.cs")));
             Assert.Contains("Url = GetValue(\"RENRORIA_APPLICATION_URL\", \"http://127.0.0.1/login.html\");", File.ReadAllText(Path.Combine(tests, "BaseTestFixtureConfiguration.cs")));
             string landingPageTests = File.ReadAllText(Path.Combine(tests, "PageTests", "HomePageTests.cs"));
             Assert.Contains("frontPage = basePage;", landingPageTests);

@@ -1,6 +1,8 @@
 using System.Linq;
 using HtmlAgilityPack;
+using Renroria.Web.Enroller;
 using Renroria.Web.HtmlUtilityPack;
+using Renroria.Web.ObjectRepository;
 using Xunit;
 
 namespace FenleLia.Tests
@@ -36,6 +38,20 @@ namespace FenleLia.Tests
             HtmlDocument document = HtmlUtilities.GetHtmlDocument(Html);
 
             Assert.Null(HtmlUtilities.GetHtmlNodeUniqueLocatorId(Html, Find(document, "//a[text()='Home']"), "href", "//body"));
+        }
+
+        [Fact]
+        public void LinkTextNamesALinkAndLocatorsKeepEachStep()
+        {
+            const string page = "<html><body><div class=\"main\"><h1>Orders</h1></div><a href='a.html'>Open orders</a></body></html>";
+            HtmlDocument document = HtmlUtilities.GetHtmlDocument(page);
+            var enroller = new GenericEnroller(new GenericObjectRepository(), new EnrollerConfiguration { IdentifierLocator = "//div[@class=\"main\"]/h1" });
+
+            string identifier = enroller.GetPageIdentifierLocator("http://127.0.0.1/", page, document.DocumentNode);
+
+            Assert.Equal("Open orders", HtmlUtilities.GetHtmlNodeUniqueLocatorIdValues(Find(document, "//a"), "linktext"));
+            Assert.Equal("By.XPath(\"//div[@class=\\\"main\\\"]/h1[normalize-space()='Orders']\")", identifier);
+            Assert.Equal("@id='x'", EnrollerUtilities.GetControlLocatorPredicate("By.XPath(\"//div[@id='x']\")"));
         }
 
         [Fact]

@@ -46,6 +46,19 @@ namespace FenleLia.Tests
         }
 
         [Fact]
+        public void ALoginStepAsksForItsParameters()
+        {
+            var configuration = CodeGenerationTests.CreateSolution();
+            FrameworkManagerProject.OnCodeGeneration(configuration, ObjectRepositoryTests.CreateShop());
+            var project = new ScriptBuilderProject();
+            project.LoadObjectRepositoryFiles(configuration.GetCodeGeneratorPath());
+
+            ScriptBuilderConfigurationActionword login = project.UpdateListsOfActionWords("", "login").Single();
+
+            Assert.Equal(new[] { "userId", "password" }, project.GetListOfMethodArguments(login.Type, login.Page, "Login").Keys);
+        }
+
+        [Fact]
         public void TheBuilderRefusesAScriptWithoutNameOrCategory()
         {
             var messages = new List<string>();

@@ -76,6 +76,14 @@ namespace Renroria.Web.Generator.Utilities
         }
 
         /// <summary>
+        /// The text escaped for a C# string literal of the generated code.
+        /// </summary>
+        public static string GetCSharpString(string value)
+        {
+            return value?.Replace("\\", "\\\\").Replace("\"", "\\\"");
+        }
+
+        /// <summary>
         /// Re-indents generated lines by tracking braces, four spaces per level. Only the leading
         /// character of each trimmed line is inspected, so braces in the middle or at the end of a
         /// line do not change the level.
@@ -134,8 +142,9 @@ namespace Renroria.Web.Generator.Utilities
             if (string.IsNullOrEmpty(fileName))
                 throw new ArgumentNullException("Filename must have a value...");
 
-            // The directory must already exist, because nothing here creates it.
-            if (!Directory.Exists(Path.GetDirectoryName(fileName)))
+            // The directory must already exist, because nothing here creates it. A bare file name
+            // is in the current directory.
+            if (Path.GetDirectoryName(fileName) != "" && !Directory.Exists(Path.GetDirectoryName(fileName)))
                 throw new DirectoryNotFoundException("Directory '"+ Path.GetDirectoryName(fileName) + "' must exist...");
 
             if (!overwrite && File.Exists(fileName))
