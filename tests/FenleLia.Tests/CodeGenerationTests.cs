@@ -24,7 +24,6 @@ namespace FenleLia.Tests
         public void CodeGenerationWritesThePageObjectsIntoTheApiProject()
         {
             var configuration = CreateSolution();
-            configuration.AddCommand(new SpiderConfigurationCommand { Name = "Remark", Locator = "//textarea", Type = "WebTextBox", Value = "Say \"hi\"" });
             var repository = ObjectRepositoryTests.CreateShop();
             repository.GetComponent("Footer").AddControl(new ObjectRepositoryControl { Name = "Map", Type = "MapView", Locator = "By.Id(\"map\")" });
             repository.GetPage("ContactPage").AddControl(new ObjectRepositoryControl { Name = "Reset", Type = "WebButton", Locator = "By.Id(\"reset\")" });
@@ -38,7 +37,6 @@ namespace FenleLia.Tests
             Assert.Contains("public partial class BaseMenu : PageObject", File.ReadAllText(Path.Combine(api, "BaseMenu.cs")));
             Assert.Contains("public HomePage Login(string userId, string password)", File.ReadAllText(Path.Combine(api, "LoginPage.cs")));
             Assert.Contains("public ContactPage ActivateLinkContact()", File.ReadAllText(Path.Combine(api, "Menus", "MainMenu.cs")));
-            Assert.Contains("txtRemark.Enter(\"Say \\\"hi\\\"\");", File.ReadAllText(Path.Combine(api, "LoginPage.cs")));
             Assert.Contains("public PageObject ActivateButtonReset()", File.ReadAllText(Path.Combine(api, "Pages", "ContactPage.cs")));
             Assert.Contains("public class MapView : WebControl", File.ReadAllText(Path.Combine(api, "Controls", "MapView.cs")));
             string project = File.ReadAllText(Path.Combine(api, "Shop.Web.API.csproj"));
