@@ -242,7 +242,6 @@ namespace Renroria.Web.ObjectRepository
             using (TextWriter textWriter = new StreamWriter(fileName))
             {
                 serializer.Serialize(textWriter, this);
-                textWriter.Close();
             }
         }
         public void LoadXmlFile(string filename)
@@ -261,7 +260,6 @@ namespace Renroria.Web.ObjectRepository
                 GenericObjectRepository or = (GenericObjectRepository)serializer.Deserialize(fs);
 
                 project = or.project;
-                fs.Close();
             }
         }
         #endregion

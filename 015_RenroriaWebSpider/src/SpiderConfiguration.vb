@@ -1103,10 +1103,9 @@ Public Class SpiderConfiguration
             settings.XmlResolver = Nothing
             Using reader As XmlReader = XmlReader.Create(inputStream, settings)
                 Dim configurations As SpiderConfiguration = DirectCast(serializer.Deserialize(reader), SpiderConfiguration)
-                ' Assigned before the stream is closed; the loaded instance itself is dropped.
+                ' Only project is kept; the loaded instance itself is dropped.
                 project = configurations.project
             End Using
-            inputStream.Close()
         End Using
     End Sub
 
