@@ -246,12 +246,12 @@ namespace FenleLia.Utilities
 
 			//NOTE: can override by creating an environment variable =
 			//set NUGET=C:\Tools\nuget.exe
-			String environmentVariableName = System.Environment.GetEnvironmentVariable("NUGET");
+			String environmentVariable = System.Environment.GetEnvironmentVariable("NUGET");
 			// A non-empty NUGET variable replaces the default beside the running application;
 			// either way the file must exist.
-			if (!String.IsNullOrEmpty(environmentVariableName))
+			if (!String.IsNullOrEmpty(environmentVariable))
 			{
-				nugetFullPath = environmentVariableName;
+				nugetFullPath = environmentVariable;
 			}
 
 			if (!File.Exists(nugetFullPath))
@@ -273,12 +273,12 @@ namespace FenleLia.Utilities
 
 			//NOTE: can override by creating an environment variable =
 			//set MSBUILD=C:\Program Files (x86)\Microsoft Visual Studio\2019\Community\MSBuild\Current\Bin\MSBuild.exe
-			String environmentVariableName = System.Environment.GetEnvironmentVariable("MSBUILD");
+			String environmentVariable = System.Environment.GetEnvironmentVariable("MSBUILD");
 			// A non-empty MSBUILD variable replaces the fixed default path, which is checked like
 			// any other.
-			if (!String.IsNullOrEmpty(environmentVariableName))
+			if (!String.IsNullOrEmpty(environmentVariable))
 			{
-				msbuildFullPath = environmentVariableName;
+				msbuildFullPath = environmentVariable;
 			}
 
 			if (!File.Exists(msbuildFullPath))
