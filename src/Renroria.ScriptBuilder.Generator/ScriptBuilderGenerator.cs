@@ -369,7 +369,7 @@ namespace Renroria.ScriptBuilder.Generator
 
         internal static bool IsActionwordValidation(ScriptBuilderConfigurationActionword actionword)
         {
-            if (actionword.Type == 5)
+            if (actionword.Type == (int)ActionwordTypeIds.Validation)
             {
                 return true;
             }
