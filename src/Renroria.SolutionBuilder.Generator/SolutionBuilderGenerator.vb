@@ -145,9 +145,9 @@ Public Module SolutionBuilderGenerator
                 ' becomes "Shop.Web.API.csproj".
                 Dim newFileName As String = oldFileName.Replace(oldName, newName)
                 If oldFileName <> newFileName Then
-                    Dim oldDirName = System.IO.Path.Combine(destFolder, oldFileName)
-                    Dim newDirName = System.IO.Path.Combine(destFolder, newFileName)
-                    System.IO.File.Move(oldDirName, newDirName)
+                    Dim oldFilePath = System.IO.Path.Combine(destFolder, oldFileName)
+                    Dim newFilePath = System.IO.Path.Combine(destFolder, newFileName)
+                    System.IO.File.Move(oldFilePath, newFilePath)
                 End If
             Next fileName
 
@@ -171,10 +171,10 @@ Public Module SolutionBuilderGenerator
     ''' <summary>
     ''' File.Create overwrites any existing file. WriteLine appends a newline after the content.
     ''' </summary>
-    Private Sub CreateTxtFileFolder(fileToBeCreated As String, stringArg As String)
+    Private Sub CreateTxtFileFolder(fileToBeCreated As String, content As String)
         Using fileStream As FileStream = File.Create(fileToBeCreated)
             Using sw As New StreamWriter(fileStream)
-                sw.WriteLine(stringArg)
+                sw.WriteLine(content)
             End Using
         End Using
     End Sub
