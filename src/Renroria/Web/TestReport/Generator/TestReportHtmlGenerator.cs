@@ -114,7 +114,7 @@ namespace Renroria.Web.TestReport.Generator
         internal static List<string> CreateCoverageChartAsHtmlCode(int numberOfTests, int numberOfPassed, int numberOfSkipped, int numberOfInconclusive, int numberOfFailed)
         {
             List<string> list = new List<string>();
-            float percent = ((float)numberOfPassed / (float)numberOfTests) * 100;
+            float percent = ((float)numberOfPassed / numberOfTests) * 100;
             if (float.IsNaN(percent)) { percent = 0; }
             
             list.Add("<div class='status'>");
@@ -213,8 +213,8 @@ namespace Renroria.Web.TestReport.Generator
 
             foreach (DataRow row in dataTable.Rows)
             {
-                string value2 = row[NUnitColumns.Status.ToString()].ToString();
-                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", value2);
+                string rowStatus = row[NUnitColumns.Status.ToString()].ToString();
+                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", rowStatus);
             }
 
             return GenericHtmlUtilities.GenerateTableAsGridCodeLines(dataTable);
@@ -235,8 +235,8 @@ namespace Renroria.Web.TestReport.Generator
 
             foreach (DataRow row in dataTable.Rows)
             {
-                string value2 = row[NUnitColumns.Status.ToString()].ToString();
-                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", value2);
+                string rowStatus = row[NUnitColumns.Status.ToString()].ToString();
+                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", rowStatus);
             }
 
             return GenericHtmlUtilities.GenerateTableAsGridCodeLines(dataTable);
@@ -262,8 +262,8 @@ namespace Renroria.Web.TestReport.Generator
                 {
                     row[NUnitColumns.Message.ToString()] = WebUtility.HtmlEncode(row[NUnitColumns.Message.ToString()].ToString());
                 }
-                string value2 = row[NUnitColumns.Status.ToString()].ToString();
-                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", value2);
+                string rowStatus = row[NUnitColumns.Status.ToString()].ToString();
+                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", rowStatus);
             }
    
             return GenericHtmlUtilities.GenerateTableAsGridCodeLines(dataTable);
@@ -284,8 +284,8 @@ namespace Renroria.Web.TestReport.Generator
 
             foreach (DataRow row in dataTable.Rows)
             {
-                string value2 = row[NUnitColumns.Status.ToString()].ToString();
-                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", value2);
+                string rowStatus = row[NUnitColumns.Status.ToString()].ToString();
+                row[NUnitColumns.Status.ToString()] = string.Format("<div class='{0}'>{0}</div>", rowStatus);
             }
 
             return GenericHtmlUtilities.GenerateTableAsGridCodeLines(dataTable);
@@ -528,32 +528,32 @@ namespace Renroria.Web.TestReport.Generator
 
         internal static string GetLogType(string input, Regex typePattern)
         {
-            string mixType = "";
+            string logType = "";
             if (typePattern.Match(input).Groups[1].Value == "INFO")
             {
-                mixType = "info";
+                logType = "info";
             }
             else if (typePattern.Match(input).Groups[1].Value == "ACTION")
             {
-                mixType = "action";
+                logType = "action";
             }
             else if (typePattern.Match(input).Groups[1].Value == "DEBUG")
             {
-                mixType = "debug";
+                logType = "debug";
             }
             else if (typePattern.Match(input).Groups[1].Value == "WARN")
             {
-                mixType = "warn";
+                logType = "warn";
             }
             else if (typePattern.Match(input).Groups[1].Value == "ERROR")
             {
-                mixType = "error";
+                logType = "error";
             }
             else if (typePattern.Match(input).Groups[1].Value == "COMMENT")
             {
-                mixType = "comment";
+                logType = "comment";
             }
-            return mixType;
+            return logType;
         }
 
         internal static void DeleteEmptyRows(DataTable table)

@@ -126,10 +126,8 @@ namespace Renroria.Web.TestReport.Generator
         {
             // The column names are copied into a list first, because removing a column while
             // enumerating dataTable.Columns directly would invalidate the enumerator.
-            foreach (var dtColumnName in dataTable.Columns.Cast<DataColumn>().Select(dc => dc.ColumnName).ToList())
+            foreach (var columnName in dataTable.Columns.Cast<DataColumn>().Select(dc => dc.ColumnName).ToList())
             {
-                // The column name is held in a local so the lambda below tests the current column.
-                var columnName = dtColumnName;
                 // All() returns true when there are no rows, so an empty table loses every column,
                 // not just the unused ones.
                 if (dataTable.AsEnumerable().All(dr => dr.IsNull(columnName)))
