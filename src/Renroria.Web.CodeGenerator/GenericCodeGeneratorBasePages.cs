@@ -70,13 +70,11 @@ namespace Renroria.Web.CodeGenerator
 
             foreach (var menu in objectRepository.GetListOfMenus())
             {
-                {
-                    listOfLines.Add(String.Format("public {0} Get{0}()", menu.Name));
-                    listOfLines.Add(String.Format("{{"));
-                    listOfLines.Add(String.Format("return {0};", menu.Name));
-                    listOfLines.Add(String.Format("}}"));
-                    listOfLines.Add(String.Format(""));
-                }
+                listOfLines.Add(String.Format("public {0} Get{0}()", menu.Name));
+                listOfLines.Add(String.Format("{{"));
+                listOfLines.Add(String.Format("return {0};", menu.Name));
+                listOfLines.Add(String.Format("}}"));
+                listOfLines.Add(String.Format(""));
             }
 
             foreach (var component in objectRepository.GetListOfComponents())
@@ -322,11 +320,9 @@ namespace Renroria.Web.CodeGenerator
 
         internal static List<string> GenerateSnippetListOfLines(string value)
         {
-            var newListOfLines = new List<string>();
             // Splits only on CRLF; a template with bare LF line endings stays a single line, and a
             // trailing CRLF produces a final empty line.
-            newListOfLines = value.Split(new string[] { "\r\n" }, StringSplitOptions.None).ToList();
-            return newListOfLines;
+            return value.Split(new string[] { "\r\n" }, StringSplitOptions.None).ToList();
         }
 
         /// <summary>

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using Microsoft.VisualBasic;
 using Renroria.Web.Generator.Utilities;
 using Renroria.Web.ObjectRepository;
 
