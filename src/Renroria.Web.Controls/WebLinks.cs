@@ -22,10 +22,10 @@ namespace Renroria.Web.Controls
         {
             // Entries are separated by "; " or ";", and empty entries are dropped. Example: "Home;
             // Admin;Users;" clicks Home, Admin and Users in that order.
-            foreach (string listOfLinkText in ListOfLinkTexts.Split(new[] { "; ", ";" },
+            foreach (string linkText in ListOfLinkTexts.Split(new[] { "; ", ";" },
                 StringSplitOptions.RemoveEmptyEntries).ToList())
             {
-                new WebLink(Driver, By.LinkText(listOfLinkText)).Click();
+                new WebLink(Driver, By.LinkText(linkText)).Click();
             }
         }
 

@@ -18,10 +18,9 @@ namespace Renroria.Web.Controls
             StartHighlight();
             var delta = 0;
             var direction = true;
-            var thisSlider = GetAttribute("value");
             // Both values must parse as integers, or FormatException is thrown.
             var providedSlider = int.Parse(value);
-            var currentSlider = int.Parse(thisSlider);
+            var currentSlider = int.Parse(GetAttribute("value"));
             if (providedSlider < 0)
             {
                 direction = false;
@@ -47,7 +46,7 @@ namespace Renroria.Web.Controls
                 {
                     SendKeys(Keys.ArrowRight);
                 }
-                else if (!direction)
+                else
                 {
                     SendKeys(Keys.ArrowLeft);
                 }
