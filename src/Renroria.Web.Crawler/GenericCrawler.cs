@@ -181,7 +181,7 @@ namespace Renroria.Web.Crawler
 
                                             control.Pane = paneControl.Name;
                                             control.XPath = controlNode.XPath;
-                                            control.Text = GetElementIdentifier(controlNode); ;
+                                            control.Text = GetElementIdentifier(controlNode);
                                             control.Href = href;
 
                                             // Ignored panes mark their controls as done instead of

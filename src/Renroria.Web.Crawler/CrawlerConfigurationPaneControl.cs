@@ -95,7 +95,7 @@ namespace Renroria.Web.Crawler
     /// </summary>
     public bool IsTypeMenu()
     {
-      return this.Type == 0;
+      return this.Type == (int)CrawlerPaneControlType.Menu;
     }
 
     /// <summary>
@@ -103,7 +103,7 @@ namespace Renroria.Web.Crawler
     /// </summary>
     public bool IsTypeComponent()
     {
-      return this.Type == 1;
+      return this.Type == (int)CrawlerPaneControlType.Component;
     }
 
     /// <summary>
@@ -111,7 +111,7 @@ namespace Renroria.Web.Crawler
     /// </summary>
     public bool IsTypePage()
     {
-      return this.Type == 2;
+      return this.Type == (int)CrawlerPaneControlType.Page;
     }
 
     /// <summary>
@@ -119,7 +119,7 @@ namespace Renroria.Web.Crawler
     /// </summary>
     public bool IsTypeIgnored()
     {
-      return this.Type == 3;
+      return this.Type == (int)CrawlerPaneControlType.Ignored;
     }
   }
 }
