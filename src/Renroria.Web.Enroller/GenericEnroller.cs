@@ -295,9 +295,7 @@ namespace Renroria.Web.Enroller
         {
             foreach (ObjectRepositoryControl control in container.ListOfControls)
             {
-                String newCtlValue = Regex.Replace(control.Name, pattern, newValue);
-
-                control.Name = newCtlValue;
+                control.Name = Regex.Replace(control.Name, pattern, newValue);
             }
         }
         internal String GetAliasPattern(String value)
@@ -333,7 +331,7 @@ namespace Renroria.Web.Enroller
             if (this.configuration.EnrollerIncludePostProcessCommonControls)
             {
                 // Any pane control of another type turns this whole step off, not just part of it.
-                if (this.configuration.ListOfPaneControls.All(p => p.Type == 2))
+                if (this.configuration.ListOfPaneControls.All(p => p.Type == (int)EnrollerPaneControlType.Page))
                 {
                     Int32 numberOfPages = this.objectRepository.GetListOfPages().Count;
                     String mainMenuName = "MainMenu";
@@ -953,8 +951,6 @@ namespace Renroria.Web.Enroller
 
                         if (index > -1)
                         {
-                            HtmlNode testNode = node.SelectSingleNode(matchingIdentifierLocator);
-
                             if (!String.IsNullOrEmpty(matchingIdentifierLocator))
                             {
                                 matchingIdentifierLocator = matchingIdentifierLocator.Replace("\"", "\\\"");
@@ -1272,9 +1268,9 @@ namespace Renroria.Web.Enroller
 
                         if (absoluteUrl.Contains("?"))
                         {
-                            List<String> params1 = absoluteUrl.Split(new Char[] { '?' }).ToList();
+                            List<String> urlParts = absoluteUrl.Split(new Char[] { '?' }).ToList();
 
-                            if (params1.Count == 2 && url == params1[0])
+                            if (urlParts.Count == 2 && url == urlParts[0])
                             {
                                 return target;
                             }

@@ -60,7 +60,7 @@ namespace Renroria.Web.Enroller
         /// </summary>
         public bool IsTypeMenu()
         {
-            if (Type == 0)
+            if (Type == (int)EnrollerPaneControlType.Menu)
             {
                 return true;
             }
@@ -69,7 +69,7 @@ namespace Renroria.Web.Enroller
 
         public bool IsTypeComponent()
         {
-            if (Type == 1)
+            if (Type == (int)EnrollerPaneControlType.Component)
             {
                 return true;
             }
@@ -78,7 +78,7 @@ namespace Renroria.Web.Enroller
 
         public bool IsTypePage()
         {
-            if (Type == 2)
+            if (Type == (int)EnrollerPaneControlType.Page)
             {
                 return true;
             }
@@ -87,7 +87,7 @@ namespace Renroria.Web.Enroller
 
         public bool IsTypeIgnored()
         {
-            if (Type == 3)
+            if (Type == (int)EnrollerPaneControlType.Ignored)
             {
                 return true;
             }

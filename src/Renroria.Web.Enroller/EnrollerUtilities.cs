@@ -1,6 +1,5 @@
 using System.Text.RegularExpressions;
 using System.IO;
-using Microsoft.VisualBasic;
 using HtmlAgilityPack;
 using System.Collections.Generic;
 using System;
@@ -14,12 +13,9 @@ namespace Renroria.Web.Enroller
         #region CSharp Utilities
         public static bool IsValidCSharpClass(string className)
         {
-            // Check if the first character is a unicode letter
-            bool isValid = true;
-
-            // Check if the class name is a valid identifier
-            return isValid 
-                && Regex.IsMatch(className, @"^[\p{Lu}\p{Ll}\p{Lt}\p{Lm}\p{Lo}]")
+            // Check if the first character is a unicode letter and the class name a valid
+            // identifier
+            return Regex.IsMatch(className, @"^[\p{Lu}\p{Ll}\p{Lt}\p{Lm}\p{Lo}]")
                 && Regex.IsMatch(className, @"^[^\W]+$");
         }
         #endregion
@@ -28,14 +24,10 @@ namespace Renroria.Web.Enroller
 
         public static string Capitalize(string value)
         {
-#region CodeContext
-
             if (string.IsNullOrWhiteSpace(value))
             {
                 return "";
             }
-
-#endregion
 
             // Uppercases the first word character of the string and each one right after
             // whitespace; the rest of each word keeps its case, so "my PAGE" becomes "My PAGE".
@@ -44,14 +36,10 @@ namespace Renroria.Web.Enroller
 
         public static string PascalCasing(string value, bool isPage = true)
         {
-#region CodeContext
-
             if (string.IsNullOrWhiteSpace(value))
             {
                 return null;
             }
-
-#endregion
 
             // Remove special characters, double spaces, and capitalize
             value = EnrollerUtilities.RemoveSpecialCharacters(value);
@@ -93,14 +81,10 @@ namespace Renroria.Web.Enroller
 
         public static string RemoveSpecialCharacters(string value)
         {
-#region CodeContext
-
             if (string.IsNullOrWhiteSpace(value))
             {
                 return "";
             }
-
-#endregion
 
             // Any character that is not a word character, apostrophe or Scandinavian letter
             // becomes a space, and so does underscore, because \w would otherwise keep it.
@@ -113,16 +97,12 @@ namespace Renroria.Web.Enroller
 
         public static string RemoveFileNameExtension(string fileName)
         {
-#region CodeContext
-
             if (fileName.Contains('.'))
             {
                 return fileName.Substring(0, fileName.LastIndexOf('.'));
             }
 
             return fileName;
-
-#endregion
         }
         #endregion
 
