@@ -387,9 +387,9 @@ namespace Renroria.Web.Generator.Utilities
                 path.Add(p);
                 // The recursion continues from the first other page that has a control targeting
                 // this page.
-                ObjectRepositoryPage np = (from lscr in objectRepository.GetListOfPages() where lscr.Name != page.Name && lscr.ListOfControls.Any(c => c.Target == page.Name) select lscr).FirstOrDefault();
-                if (np != null)
-                    return GetPageNavigationPath(objectRepository, np, path, visited);
+                ObjectRepositoryPage nextPage = (from candidate in objectRepository.GetListOfPages() where candidate.Name != page.Name && candidate.ListOfControls.Any(c => c.Target == page.Name) select candidate).FirstOrDefault();
+                if (nextPage != null)
+                    return GetPageNavigationPath(objectRepository, nextPage, path, visited);
             }
 
             // Returns null when no route ends at a menu, a component or the landing page.
@@ -422,14 +422,14 @@ namespace Renroria.Web.Generator.Utilities
         {
             // A menu qualifies through either a menu method or a control. Menu methods win when
             // both target the page.
-            ObjectRepositoryMenu menu = (from lscr in objectRepository.GetListOfMenus() where lscr.ListOfControls.Any(c => c.Target == definition.Name) || lscr.ListOfMenuMethods.Any(c => c.Target == definition.Name) select lscr).FirstOrDefault();
+            ObjectRepositoryMenu menu = (from m in objectRepository.GetListOfMenus() where m.ListOfControls.Any(c => c.Target == definition.Name) || m.ListOfMenuMethods.Any(c => c.Target == definition.Name) select m).FirstOrDefault();
             if (menu != null)
             {
-                ObjectRepositoryMenuMethod menuMethod = (from lscr in menu.ListOfMenuMethods where lscr.Target == definition.Name select lscr).FirstOrDefault();       
+                ObjectRepositoryMenuMethod menuMethod = (from method in menu.ListOfMenuMethods where method.Target == definition.Name select method).FirstOrDefault();       
                 if (menuMethod != null)
                     return string.Format("{0}.{1}", GetMenuClassMethod(menu.Name), GetActivateMenuMethod(menuMethod));
 
-                ObjectRepositoryControl control = (from lscr in menu.ListOfControls where lscr.Target == definition.Name select lscr).FirstOrDefault();
+                ObjectRepositoryControl control = (from c in menu.ListOfControls where c.Target == definition.Name select c).FirstOrDefault();
                 if (control != null)
                     return string.Format("{0}.{1}", GetMenuClassMethod(menu.Name), GetActivateMethod(control));
             }
