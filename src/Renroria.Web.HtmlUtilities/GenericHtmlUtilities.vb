@@ -146,26 +146,25 @@ Public Function GenerateTableAsPropertiesCodeLines(dataTable As DataTable, Optio
          For Each row As DataRow In dataTable.Rows
             listOfLines.Add($"<tr valign='top'>")
 
-            Dim r As Integer = 0
+            Dim columnIndex As Integer = 0
             For Each column As DataColumn In dataTable.Columns
                ' Cells are written as given, so callers can put links, pictures and markup in them
                ' and encode plain text themselves.
-               Dim s As String = row.Item(column.ColumnName).ToString()
-               Dim encoded As String = s
+               Dim value As String = row.Item(column.ColumnName).ToString()
 
                ' The first column is treated as the property name and shown bold. Every later
                ' column is a value and is the only kind that can be right-aligned.
-               If (r = 0) Then
-                  listOfLines.Add($"<td class='List'><b>{encoded}</b></td>")
+               If (columnIndex = 0) Then
+                  listOfLines.Add($"<td class='List'><b>{value}</b></td>")
                Else
-                  If (alignTextNumbers AndAlso IsTextNumber(s)) Then
-                     listOfLines.Add($"<td class='List' align='right'>{encoded}</td>")
+                  If (alignTextNumbers AndAlso IsTextNumber(value)) Then
+                     listOfLines.Add($"<td class='List' align='right'>{value}</td>")
                   Else
-                     listOfLines.Add($"<td class='List'>{encoded}</td>")
+                     listOfLines.Add($"<td class='List'>{value}</td>")
                   End If
                End If
 
-               r += 1
+               columnIndex += 1
             Next
 
             listOfLines.Add($"</tr>")
@@ -231,12 +230,12 @@ Public Function GenerateTableAsGridCodeLines(dataTable As DataTable) As List(Of 
 
       listOfLines.Add($"<tbody>")
 
-      Dim r As Integer = 0
+      Dim rowIndex As Integer = 0
       For Each row As DataRow In dataTable.Rows
 
-         ' The first data row (r = 0) stays plain and every second row gets the "odd" class, which
-         ' the style sheet shades whitesmoke to stripe the grid.
-         If (r Mod 2 = 0) Then ' even.
+         ' The first data row (rowIndex = 0) stays plain and every second row gets the "odd" class,
+         ' which the style sheet shades whitesmoke to stripe the grid.
+         If (rowIndex Mod 2 = 0) Then ' even.
             listOfLines.Add($"<tr>")
          Else
             listOfLines.Add($"<tr class='odd'>")
@@ -245,17 +244,16 @@ Public Function GenerateTableAsGridCodeLines(dataTable As DataTable) As List(Of 
             For Each col As DataColumn In dataTable.Columns
                ' DBNull becomes an empty string here, so missing values give empty, left-aligned
                ' cells. Cells are written as given, as in the properties table.
-               Dim s As String = row.Item(col.ColumnName).ToString()
-               Dim encoded As String = s
-               If (IsTextNumber(s)) Then
-                  listOfLines.Add($"<td align='center'>{encoded}</td>")
+               Dim value As String = row.Item(col.ColumnName).ToString()
+               If (IsTextNumber(value)) Then
+                  listOfLines.Add($"<td align='center'>{value}</td>")
                Else
-                  listOfLines.Add($"<td>{encoded}</td>")
+                  listOfLines.Add($"<td>{value}</td>")
                End If
             Next
 
          listOfLines.Add($"</tr>")
-         r += 1
+         rowIndex += 1
       Next
 
       listOfLines.Add($"</tbody>")
@@ -271,7 +269,6 @@ End Function
 ''' </summary>
 ''' <param name="text">The value to check.</param>
 Friend Function IsTextNumber(text As String) As Boolean
-   Dim resultBoolean As Boolean = False
    Dim resultInt As Int32 = 0
    Dim resultDouble As Double = 0.0
    Dim resultDecimal As Decimal = Nothing
@@ -283,14 +280,13 @@ Friend Function IsTextNumber(text As String) As Boolean
    ' Parsing uses the current culture, so "1,5" or "1.000" may count as a number on one machine
    ' and not another. Double.TryParse also accepts the culture's NaN and infinity symbols, while
    ' null, empty or blank text gives False.
-   resultBoolean = Int32.TryParse(text, resultInt) OrElse
+   Return Int32.TryParse(text, resultInt) OrElse
                    Double.TryParse(text, resultDouble) OrElse
                    Decimal.TryParse(text, resultDecimal) OrElse
                    Int64.TryParse(text, resultLong) OrElse
                    Byte.TryParse(text, resultByte) OrElse
                    Int16.TryParse(text, resultShort) OrElse
                    Single.TryParse(text, resultFloat)
-   Return resultBoolean
 End Function
 #End Region
 
