@@ -39,7 +39,7 @@ namespace Renroria.Web.HtmlUtilityPack
             }
             if (node.Name == "input")
             {
-                string attributeValue = node.GetAttributeValue("type", (string) null);
+                string attributeValue = node.GetAttributeValue("type", null);
                 if (attributeValue != null)
                 {
                     if (attributeValue == "button" || attributeValue == "submit" || attributeValue == "reset")
@@ -85,7 +85,7 @@ namespace Renroria.Web.HtmlUtilityPack
             {
                 return HtmlUtilities.GetHtmlNodeInnerText(htmlNode);
             }
-            return (string) null;
+            return null;
         }
 
         public static string GetHtmlNodeInnerText(HtmlNode node)
@@ -97,7 +97,7 @@ namespace Renroria.Web.HtmlUtilityPack
             }
             catch (Exception)
             {
-                return (string) null;
+                return null;
             }
         }
 
@@ -118,17 +118,17 @@ namespace Renroria.Web.HtmlUtilityPack
             HtmlNode documentNode = doc.DocumentNode;
             if (documentNode != null)
             {
-                HtmlNode htmlNode1 = documentNode.SelectSingleNode(xpath);
-                if (htmlNode1 != null)
+                HtmlNode node = documentNode.SelectSingleNode(xpath);
+                if (node != null)
                 {
-                    HtmlNode htmlNode2 = htmlNode1.ParentNode;
+                    HtmlNode ancestor = node.ParentNode;
                     // Walks up to the nearest ancestor carrying an id. For /html/body/div[2]/span
                     // with div[2] id="main", the result is //div[@id='main']/span. Without such an
                     // ancestor the xpath is returned unchanged.
-                    while (htmlNode2 != null && htmlNode2.Attributes["id"] == null)
-                        htmlNode2 = htmlNode2.ParentNode;
-                    if (htmlNode2 != null)
-                        return xpath.Replace(htmlNode2.XPath, string.Format("//{0}[@id={1}]", (object) htmlNode2.Name, (object) GetXPathLiteral(htmlNode2.Attributes["id"].Value)));
+                    while (ancestor != null && ancestor.Attributes["id"] == null)
+                        ancestor = ancestor.ParentNode;
+                    if (ancestor != null)
+                        return xpath.Replace(ancestor.XPath, string.Format("//{0}[@id={1}]", ancestor.Name, GetXPathLiteral(ancestor.Attributes["id"].Value)));
                 }
             }
             return xpath;
@@ -137,14 +137,14 @@ namespace Renroria.Web.HtmlUtilityPack
         public static bool IsHtmlNodeVisible(HtmlNode node)
         {
             HtmlAttribute attribute = node.Attributes["style"];
-            bool flag = false;
+            bool isVisible = false;
             // A node counts as visible only when its own style and the style of every ancestor up
             // to the document node pass the check.
             if (attribute == null || HtmlUtilities.GetHtmlNodeStyleVisibility(attribute.Value))
-                flag = true;
-            if (flag && node.ParentNode != null)
+                isVisible = true;
+            if (isVisible && node.ParentNode != null)
                 return HtmlUtilities.IsHtmlNodeVisible(node.ParentNode);
-            return flag;
+            return isVisible;
         }
 
         public static bool GetHtmlNodeStyleVisibility(string style)
@@ -154,14 +154,14 @@ namespace Renroria.Web.HtmlUtilityPack
             Dictionary<string, string> mapOfHtmlNodeStyles = HtmlUtilities.GetMapOfHtmlNodeStyles(style);
             if (mapOfHtmlNodeStyles.ContainsKey("display"))
             {
-                string str = mapOfHtmlNodeStyles["display"];
-                if (str != null && str == "none")
+                string display = mapOfHtmlNodeStyles["display"];
+                if (display != null && display == "none")
                     return false;
             }
             if (mapOfHtmlNodeStyles.ContainsKey("visibility"))
             {
-                string str = mapOfHtmlNodeStyles["visibility"];
-                if (str != null && str == "hidden")
+                string visibility = mapOfHtmlNodeStyles["visibility"];
+                if (visibility != null && visibility == "hidden")
                     return false;
             }
             return true;
@@ -173,16 +173,15 @@ namespace Renroria.Web.HtmlUtilityPack
             // All whitespace is removed first, so "display : none" and "display:none" give the
             // same entry.
             string input = Regex.Replace(style, "\\s+", "");
-            char[] chArray = new char[1] { ';' };
-            foreach (string str in input.Split(chArray, StringSplitOptions.RemoveEmptyEntries))
+            foreach (string declaration in input.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries))
             {
-                if (str.Contains(":"))
+                if (declaration.Contains(":"))
                 {
-                    string[] strArray = str.Split(':');
+                    string[] parts = declaration.Split(':');
                     // Only the first declaration of a property is kept. Splitting on ':' keeps
                     // only the part between the first and second colon as the value.
-                    if (!dictionary.ContainsKey(strArray[0]))
-                        dictionary.Add(strArray[0], strArray[1]);
+                    if (!dictionary.ContainsKey(parts[0]))
+                        dictionary.Add(parts[0], parts[1]);
                 }
             }
             return dictionary;
@@ -195,39 +194,38 @@ namespace Renroria.Web.HtmlUtilityPack
         /// </summary>
         public static string GetHtmlNodeSortedXPath(HtmlNode node, string basePath)
         {
-            string str = node.XPath.Replace(basePath, "");
-            int num1 = 0;
+            string path = node.XPath.Replace(basePath, "");
+            int position = 0;
             // The node must have a parent; a root node throws here.
-            foreach (HtmlNode htmlNode in (IEnumerable<HtmlNode>) node.ParentNode.ChildNodes)
+            foreach (HtmlNode sibling in node.ParentNode.ChildNodes)
             {
-                if (htmlNode == node)
+                if (sibling == node)
                 {
                     // A relative path without '/' is left without the [NodeN] step.
-                    if (!str.Contains('/'))
+                    if (!path.Contains('/'))
                         break;
-                    str = str.Substring(0, str.LastIndexOf('/'));
-                    str = str + "[Node" + num1.ToString("D4") + "]";
+                    path = path.Substring(0, path.LastIndexOf('/'));
+                    path = path + "[Node" + position.ToString("D4") + "]";
                     break;
                 }
-                ++num1;
+                ++position;
             }
             // Pads every index to four digits so string ordering puts [0002] before [0010].
-            return Regex.Replace(str, @"\[(\d+)\]", match => "[" + int.Parse(match.Groups[1].Value).ToString("D4") + "]");
+            return Regex.Replace(path, @"\[(\d+)\]", match => "[" + int.Parse(match.Groups[1].Value).ToString("D4") + "]");
         }
 
         public static string GetIndexOfNodeWithTag(HtmlNode node, string tag)
         {
-            char[] chArray = new char[1] { '/' };
-            string[] strArray = node.XPath.Split(chArray);
-            for (int index = strArray.Length - 1; index >= 0; --index)
+            string[] steps = node.XPath.Split(new char[] { '/' });
+            for (int index = steps.Length - 1; index >= 0; --index)
             {
                 // Prefix match, so tag "t" also matches "tr" or "table". Searching from the end
                 // returns the deepest matching step. "tr[3]" gives "3", and a step without an
                 // index gives an empty string.
-                if (strArray[index].StartsWith(tag))
-                    return Regex.Match(strArray[index], "\\d+").Value;
+                if (steps[index].StartsWith(tag))
+                    return Regex.Match(steps[index], "\\d+").Value;
             }
-            return (string) null;
+            return null;
         }
 
         public static string GetHtmlNodeSelectOptions(HtmlNode node)
@@ -238,7 +236,7 @@ namespace Renroria.Web.HtmlUtilityPack
                 if (htmlNodeCollection != null)
                 {
                     List<string> list = new List<string>();
-                    foreach (HtmlNode htmlNode in (IEnumerable<HtmlNode>) htmlNodeCollection)
+                    foreach (HtmlNode htmlNode in htmlNodeCollection)
                     {
                         string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(htmlNode);
                         if (htmlNodeInnerText != null)
@@ -246,10 +244,10 @@ namespace Renroria.Web.HtmlUtilityPack
                     }
                     // Options are joined with ';' and empty texts are skipped. A select with no
                     // option descendants returns null, not an empty string.
-                    return string.Join(";", list.Where<string>(s => !string.IsNullOrEmpty(s))).Trim().Trim(';');
+                    return string.Join(";", list.Where(s => !string.IsNullOrEmpty(s))).Trim().Trim(';');
                 }
             }
-            return (string) null;
+            return null;
         }
 
         /// <summary>
@@ -266,25 +264,24 @@ namespace Renroria.Web.HtmlUtilityPack
             HtmlDocument htmlDocument = new HtmlDocument();
             HtmlNode.ElementsFlags.Remove("form");
             htmlDocument.LoadHtml(html);
-            char[] chArray1 = new char[1] { ';' };
-            foreach (string str1 in patterns.Split(chArray1, StringSplitOptions.RemoveEmptyEntries))
+            foreach (string pattern in patterns.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries))
             {
-                if (str1 == "id" || str1 == "name")
+                if (pattern == "id" || pattern == "name")
                 {
-                    string attributeValue = node.GetAttributeValue(str1, (string) null);
+                    string attributeValue = node.GetAttributeValue(pattern, null);
                     // Values with a high digit share are not used as locators. "item12345" has 5
                     // of 9 characters as digits, which is 55 percent, so it is skipped at the
                     // default cutoff of 50.
                     if (!string.IsNullOrEmpty(attributeValue) && HtmlUtilities.GetPercentageOfDigits(attributeValue) < HtmlUtilities.thresholdOfDigits)
                     {
-                        if (htmlDocument.DocumentNode.SelectNodes("//*[@" + str1 + "=" + GetXPathLiteral(attributeValue) + "]")?.Count == 1)
-                            return str1;
-                        HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//*[@" + str1 + "=" + GetXPathLiteral(attributeValue) + "]");
+                        if (htmlDocument.DocumentNode.SelectNodes("//*[@" + pattern + "=" + GetXPathLiteral(attributeValue) + "]")?.Count == 1)
+                            return pattern;
+                        HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//*[@" + pattern + "=" + GetXPathLiteral(attributeValue) + "]");
                         if (htmlNodeCollection != null && htmlNodeCollection.Count == 1)
-                            return str1.ToUpper();
+                            return pattern.ToUpper();
                     }
                 }
-                else if (str1 == "text")
+                else if (pattern == "text")
                 {
                     string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                     if (!string.IsNullOrEmpty(htmlNodeInnerText))
@@ -295,14 +292,14 @@ namespace Renroria.Web.HtmlUtilityPack
                         {
                             HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(htmlNodeInnerText) + "]");
                             if (htmlNodeCollection != null && htmlNodeCollection.Count == 1)
-                                return str1;
+                                return pattern;
                             // A second attempt uses the HTML-encoded text, for documents whose
                             // text nodes still hold entity forms.
                             htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(WebUtility.HtmlEncode(htmlNodeInnerText)) + "]");
                             if (htmlNodeCollection != null)
                             {
                                 if (htmlNodeCollection.Count == 1)
-                                    return str1;
+                                    return pattern;
                             }
                         }
                         catch (Exception)
@@ -310,17 +307,17 @@ namespace Renroria.Web.HtmlUtilityPack
                         }
                     }
                 }
-                else if (str1 == "linktext")
+                else if (pattern == "linktext")
                 {
                     // Uses decoded raw InnerText without comment removal or whitespace collapsing,
                     // searched across the whole document rather than under xpath.
-                    string input = WebUtility.HtmlDecode(node.InnerText).Trim();
-                    if (!string.IsNullOrEmpty(input))
+                    string linkText = WebUtility.HtmlDecode(node.InnerText).Trim();
+                    if (!string.IsNullOrEmpty(linkText))
                     {
                         try
                         {
-                            if (htmlDocument.DocumentNode.SelectNodes("//" + node.Name + "[normalize-space()=" + GetXPathLiteral(input) + "]")?.Count == 1)
-                                return str1;
+                            if (htmlDocument.DocumentNode.SelectNodes("//" + node.Name + "[normalize-space()=" + GetXPathLiteral(linkText) + "]")?.Count == 1)
+                                return pattern;
                         }
                         catch (Exception)
                         {
@@ -331,17 +328,16 @@ namespace Renroria.Web.HtmlUtilityPack
                     {
                         // When the link-text match fails, a unique scoped text match is reported
                         // as "text", not "linktext".
-                        string str2 = "text";
                         try
                         {
                             HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(htmlNodeInnerText) + "]");
                             if (htmlNodeCollection != null && htmlNodeCollection.Count == 1)
-                                return str2;
+                                return "text";
                             htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[normalize-space()=" + GetXPathLiteral(WebUtility.HtmlEncode(htmlNodeInnerText)) + "]");
                             if (htmlNodeCollection != null)
                             {
                                 if (htmlNodeCollection.Count == 1)
-                                    return str2;
+                                    return "text";
                             }
                         }
                         catch (Exception)
@@ -349,18 +345,18 @@ namespace Renroria.Web.HtmlUtilityPack
                         }
                     }
                 }
-                else if (str1 == "href")
+                else if (pattern == "href")
                 {
-                    string attributeValue = node.GetAttributeValue(str1, (string) null);
+                    string attributeValue = node.GetAttributeValue(pattern, null);
                     if (!string.IsNullOrEmpty(attributeValue))
                     {
                         try
                         {
-                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[@" + str1 + "=" + GetXPathLiteral(attributeValue) + "]");
+                            HtmlNodeCollection htmlNodeCollection = htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[@" + pattern + "=" + GetXPathLiteral(attributeValue) + "]");
                             if (htmlNodeCollection != null)
                             {
                                 if (htmlNodeCollection.Count == 1)
-                                    return str1;
+                                    return pattern;
                             }
                         }
                         catch (Exception)
@@ -368,7 +364,7 @@ namespace Renroria.Web.HtmlUtilityPack
                         }
                     }
                 }
-                else if (str1 == "dot")
+                else if (pattern == "dot")
                 {
                     string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                     if (!string.IsNullOrEmpty(htmlNodeInnerText))
@@ -376,14 +372,14 @@ namespace Renroria.Web.HtmlUtilityPack
                         try
                         {
                             if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[.=" + GetXPathLiteral(htmlNodeInnerText) + "]")?.Count == 1)
-                                return str1;
+                                return pattern;
                         }
                         catch (Exception)
                         {
                         }
                     }
                 }
-                else if (str1 == "partialdot")
+                else if (pattern == "partialdot")
                 {
                     string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                     if (!string.IsNullOrEmpty(htmlNodeInnerText))
@@ -391,7 +387,7 @@ namespace Renroria.Web.HtmlUtilityPack
                         try
                         {
                             if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[contains(., " + GetXPathLiteral(htmlNodeInnerText) + ")]")?.Count == 1)
-                                return str1;
+                                return pattern;
                         }
                         catch (Exception)
                         {
@@ -401,23 +397,22 @@ namespace Renroria.Web.HtmlUtilityPack
                 else
                 {
                     List<string> collection = new List<string>();
-                    char[] chArray2 = new char[1] { ',' };
                     // Each comma-separated part adds one predicate. Parts with no value on the
                     // node are dropped, so the query can end up with fewer conditions than
                     // requested.
-                    foreach (string pattern1 in str1.Split(chArray2, StringSplitOptions.RemoveEmptyEntries))
+                    foreach (string part in pattern.Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries))
                     {
-                        string attributeValueComposite = HtmlUtilities.GetHtmlNodeUniqueLocatorIdAttributeValueComposite(node, pattern1);
+                        string attributeValueComposite = HtmlUtilities.GetHtmlNodeUniqueLocatorIdAttributeValueComposite(node, part);
                         if (!string.IsNullOrEmpty(attributeValueComposite))
                             collection.Add(attributeValueComposite);
                     }
                     if (collection.Count > 0)
                     {
-                        string str2 = string.Join(" and ", (IEnumerable<string>) collection);
+                        string predicate = string.Join(" and ", collection);
                         try
                         {
-                            if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[" + str2 + "]")?.Count == 1)
-                                return str1;
+                            if (htmlDocument.DocumentNode.SelectNodes(xpath + "//" + node.Name + "[" + predicate + "]")?.Count == 1)
+                                return pattern;
                         }
                         catch (Exception)
                         {
@@ -425,7 +420,7 @@ namespace Renroria.Web.HtmlUtilityPack
                     }
                 }
             }
-            return (string) null;
+            return null;
         }
 
         /// <summary>
@@ -453,17 +448,17 @@ namespace Renroria.Web.HtmlUtilityPack
         {
             if (string.IsNullOrEmpty(value))
                 return 0;
-            int num1 = value.Count<char>(new Func<char, bool>(char.IsDigit));
-            if (num1 == 0)
+            int numberOfDigits = value.Count(char.IsDigit);
+            if (numberOfDigits == 0)
                 return 0;
             // Truncates toward zero. "a1b2" gives 50, and "ab1" gives 33.
-            return (int) ((double) num1 / (double) value.Length * 100.0);
+            return (int) ((double) numberOfDigits / value.Length * 100.0);
         }
 
         public static string GetAbsoluteXPath(string xpath, string html)
         {
             if (string.IsNullOrEmpty(xpath))
-                return (string) null;
+                return null;
             HtmlDocument htmlDocument = HtmlUtilities.GetHtmlDocument(html);
             if (htmlDocument.DocumentNode != null)
             {
@@ -480,7 +475,7 @@ namespace Renroria.Web.HtmlUtilityPack
         {
             if (node != null)
             {
-                string attributeValue = node.GetAttributeValue("id", (string) null);
+                string attributeValue = node.GetAttributeValue("id", null);
                 if (!string.IsNullOrEmpty(attributeValue))
                 {
                     HtmlDocument htmlDocument = HtmlUtilities.GetHtmlDocument(html);
@@ -498,121 +493,119 @@ namespace Renroria.Web.HtmlUtilityPack
                     }
                 }
             }
-            return (string) null;
+            return null;
         }
 
         public static string GetHtmlNodeUniqueLocatorIdDescriptor(HtmlNode node, string pattern, string xpath)
         {
             if (string.IsNullOrEmpty(pattern))
-                return (string) null;
+                return null;
             // The xpath is embedded inside a double-quoted string in the generated locator code,
             // so its quotes are escaped.
             if (!string.IsNullOrEmpty(xpath))
                 xpath = xpath.Replace("\"", "\\\"");
             if (pattern == "id")
             {
-                string attributeValue = node.GetAttributeValue(pattern, (string) null);
+                string attributeValue = node.GetAttributeValue(pattern, null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.Id(\"{0}\")", (object) GetCSharpString(attributeValue));
+                    return string.Format("By.Id(\"{0}\")", GetCSharpString(attributeValue));
             }
             else if (pattern == "name")
             {
-                string attributeValue = node.GetAttributeValue(pattern, (string) null);
+                string attributeValue = node.GetAttributeValue(pattern, null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.Name(\"{0}\")", (object) GetCSharpString(attributeValue));
+                    return string.Format("By.Name(\"{0}\")", GetCSharpString(attributeValue));
             }
             else if (pattern == "ID")
             {
-                string attributeValue = node.GetAttributeValue(pattern, (string) null);
+                string attributeValue = node.GetAttributeValue(pattern, null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.XPath(\"{0}//{1}[@id={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(attributeValue.Trim())));
+                    return string.Format("By.XPath(\"{0}//{1}[@id={2}]\")", xpath, node.Name, GetCSharpString(GetXPathLiteral(attributeValue.Trim())));
             }
             else if (pattern == "NAME")
             {
-                string attributeValue = node.GetAttributeValue(pattern, (string) null);
+                string attributeValue = node.GetAttributeValue(pattern, null);
                 if (!string.IsNullOrEmpty(attributeValue))
-                    return string.Format("By.XPath(\"{0}//{1}[@name={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(attributeValue.Trim())));
+                    return string.Format("By.XPath(\"{0}//{1}[@name={2}]\")", xpath, node.Name, GetCSharpString(GetXPathLiteral(attributeValue.Trim())));
             }
             else if (pattern == "text")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.XPath(\"{0}//{1}[normalize-space()={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
+                    return string.Format("By.XPath(\"{0}//{1}[normalize-space()={2}]\")", xpath, node.Name, GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
             }
             else if (pattern == "dot")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.XPath(\"{0}//{1}[.={2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
+                    return string.Format("By.XPath(\"{0}//{1}[.={2}]\")", xpath, node.Name, GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
             }
             else if (pattern == "partialdot")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.XPath(\"{0}//{1}[contains(., {2})]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
+                    return string.Format("By.XPath(\"{0}//{1}[contains(., {2})]\")", xpath, node.Name, GetCSharpString(GetXPathLiteral(htmlNodeInnerText)));
             }
             else if (pattern == "linktext")
             {
                 string htmlNodeInnerText = HtmlUtilities.GetHtmlNodeInnerText(node);
                 if (!string.IsNullOrEmpty(htmlNodeInnerText))
-                    return string.Format("By.LinkText(\"{0}\")", (object) GetCSharpString(htmlNodeInnerText.Trim()));
+                    return string.Format("By.LinkText(\"{0}\")", GetCSharpString(htmlNodeInnerText.Trim()));
             }
             else if (pattern == "href")
             {
-                string attributeValue = node.GetAttributeValue("href", (string) null);
+                string attributeValue = node.GetAttributeValue("href", null);
                 if (!string.IsNullOrEmpty(attributeValue))
                 {
                     // Restores "&amp;" to "&" so the generated locator matches the href as a
                     // browser reports it.
-                    string str = attributeValue.Replace("&amp;", "&");
-                    return string.Format("By.XPath(\"{0}//a[@href={1}]\")", (object) xpath, (object) GetCSharpString(GetXPathLiteral(str.Trim())));
+                    string href = attributeValue.Replace("&amp;", "&");
+                    return string.Format("By.XPath(\"{0}//a[@href={1}]\")", xpath, GetCSharpString(GetXPathLiteral(href.Trim())));
                 }
             }
             else
             {
                 List<string> collection = new List<string>();
-                char[] chArray = new char[1] { ',' };
-                foreach (string pattern1 in pattern.Split(chArray, StringSplitOptions.RemoveEmptyEntries))
+                foreach (string part in pattern.Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries))
                 {
-                    string attributeValueComposite = HtmlUtilities.GetHtmlNodeUniqueLocatorIdAttributeValueComposite(node, pattern1);
+                    string attributeValueComposite = HtmlUtilities.GetHtmlNodeUniqueLocatorIdAttributeValueComposite(node, part);
                     if (!string.IsNullOrEmpty(attributeValueComposite))
                         collection.Add(attributeValueComposite);
                 }
                 if (collection.Count > 0)
                 {
-                    string str = string.Join(" and ", (IEnumerable<string>) collection);
-                    return string.Format("By.XPath(\"{0}//{1}[{2}]\")", (object) xpath, (object) node.Name, (object) GetCSharpString(str));
+                    string predicate = string.Join(" and ", collection);
+                    return string.Format("By.XPath(\"{0}//{1}[{2}]\")", xpath, node.Name, GetCSharpString(predicate));
                 }
             }
-            return (string) null;
+            return null;
         }
 
         public static string GetHtmlNodeUniqueLocatorIdValues(HtmlNode node, string pattern)
         {
             if (string.IsNullOrEmpty(pattern))
-                return (string) null;
+                return null;
             // Lowercasing maps "ID" and "NAME" onto the ordinary id and name attributes.
             string lower = pattern.ToLower();
             List<string> list = new List<string>();
-            char[] chArray = new char[1] { ',' };
-            foreach (string str in lower.Split(chArray, StringSplitOptions.RemoveEmptyEntries))
+            foreach (string part in lower.Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries))
             {
                 string text;
-                if (str == "text" || str == "linktext" || str == "dot" || str == "partialdot")
+                if (part == "text" || part == "linktext" || part == "dot" || part == "partialdot")
                 {
                     text = HtmlUtilities.GetHtmlNodeInnerText(node);
                 }
                 else
                 {
-                    text = node.GetAttributeValue(str, (string) null);
+                    text = node.GetAttributeValue(part, null);
                 }
                 if (!string.IsNullOrEmpty(text))
                     list.Add(text);
             }
             // Values are joined with single spaces. When no part yields a value, null is returned.
             if (list.Count > 0)
-                return string.Join(" ", (IEnumerable<string>) list);
-            return (string) null;
+                return string.Join(" ", list);
+            return null;
         }
 
         /// <summary>
@@ -621,33 +614,33 @@ namespace Renroria.Web.HtmlUtilityPack
         /// </summary>
         private static string GetHtmlNodeUniqueLocatorIdAttributeValueComposite(HtmlNode node, string pattern)
         {
-            string str1 = (string) null;
-            string str2 = (string) null;
+            string value = null;
+            string predicate = null;
             if (pattern == "text")
             {
-                str1 = HtmlUtilities.GetHtmlNodeInnerText(node);
-                if (!string.IsNullOrEmpty(str1))
-                    str2 = "text()=" + GetXPathLiteral(str1);
+                value = HtmlUtilities.GetHtmlNodeInnerText(node);
+                if (!string.IsNullOrEmpty(value))
+                    predicate = "text()=" + GetXPathLiteral(value);
             }
             else if (pattern == "dot")
             {
-                str1 = HtmlUtilities.GetHtmlNodeInnerText(node);
-                if (!string.IsNullOrEmpty(str1))
-                    str2 = ".=" + GetXPathLiteral(str1);
+                value = HtmlUtilities.GetHtmlNodeInnerText(node);
+                if (!string.IsNullOrEmpty(value))
+                    predicate = ".=" + GetXPathLiteral(value);
             }
             else if (pattern == "partialdot")
             {
-                str1 = HtmlUtilities.GetHtmlNodeInnerText(node);
-                if (!string.IsNullOrEmpty(str1))
-                    str2 = "contains(., " + GetXPathLiteral(str1) + ")";
+                value = HtmlUtilities.GetHtmlNodeInnerText(node);
+                if (!string.IsNullOrEmpty(value))
+                    predicate = "contains(., " + GetXPathLiteral(value) + ")";
             }
             else
             {
-                str1 = node.GetAttributeValue(pattern, (string) null);
-                if (!string.IsNullOrEmpty(str1))
-                    str2 = "@" + pattern + "=" + GetXPathLiteral(str1);
+                value = node.GetAttributeValue(pattern, null);
+                if (!string.IsNullOrEmpty(value))
+                    predicate = "@" + pattern + "=" + GetXPathLiteral(value);
             }
-            return str2;
+            return predicate;
         }
     }
 }
