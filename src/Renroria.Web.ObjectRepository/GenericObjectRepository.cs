@@ -257,9 +257,9 @@ namespace Renroria.Web.ObjectRepository
             {
                 // Only project is copied from the loaded document. The loaded graph is taken over
                 // as it is, with no checks.
-                GenericObjectRepository or = (GenericObjectRepository)serializer.Deserialize(fs);
+                GenericObjectRepository loadedRepository = (GenericObjectRepository)serializer.Deserialize(fs);
 
-                project = or.project;
+                project = loadedRepository.project;
             }
         }
         #endregion
