@@ -192,15 +192,14 @@ namespace Renroria.Web.ObjectRepositoryParser {
 			var container = new ObjectRepositoryParserContainer{ Name = name };
 			var listOfLines = new List<string>();
 			using (var reader = new StreamReader(new FileStream(filepath, FileMode.Open, FileAccess.Read))) while (!reader.EndOfStream) listOfLines.Add(reader.ReadLine());
-			var baseClass = FindBaseClassName(listOfLines);
-			container.BaseClass = baseClass;
+			container.BaseClass = FindBaseClassName(listOfLines);
 			foreach (var method in FindMethods(listOfLines)) {
 				ObjectRepositoryParserMethod newMethod = this.CreateMethod(method);
 				// Duplicate signatures within one file are kept only once.
 				if (!container.ContainsMethod(newMethod)) {
 					container.AddMethod(newMethod);
 				}
-			};
+			}
 			return container;
 		}
 
@@ -288,8 +287,7 @@ namespace Renroria.Web.ObjectRepositoryParser {
 			}
 			using (var fs = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.Read)) {
 				var s = new XmlSerializer(typeof(ObjectRepositoryParserProject));
-				var obj = (ObjectRepositoryParserProject)s.Deserialize(fs);
-				return obj;
+				return (ObjectRepositoryParserProject)s.Deserialize(fs);
 			}
 		}
 
