@@ -72,10 +72,10 @@ namespace Renroria.Web.ObjectRepositoryReport
 
       // The file name is Name followed by SubProjectName with no separator, e.g. "Shop" and
       // "Admin" give "ShopAdmin.html". A null SubProjectName adds nothing.
-      string subProjectName = string.Format("{0}{1}", configuration.Name, configuration.SubProjectName);
+      string reportName = string.Format("{0}{1}", configuration.Name, configuration.SubProjectName);
       // The backslash separator assumes a Windows path, and ObjectRepositoryPath should not end
       // with a separator.
-      SaveListOfLinesAsFile(configuration.ObjectRepositoryPath + @"\" + subProjectName + ".html", listOfPageCodeLines);
+      SaveListOfLinesAsFile(configuration.ObjectRepositoryPath + @"\" + reportName + ".html", listOfPageCodeLines);
     }
 
 
