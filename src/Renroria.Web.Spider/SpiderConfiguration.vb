@@ -1102,9 +1102,9 @@ Public Class SpiderConfiguration
             settings.DtdProcessing = DtdProcessing.Prohibit
             settings.XmlResolver = Nothing
             Using reader As XmlReader = XmlReader.Create(inputStream, settings)
-                Dim configurations As SpiderConfiguration = DirectCast(serializer.Deserialize(reader), SpiderConfiguration)
+                Dim loadedConfiguration As SpiderConfiguration = DirectCast(serializer.Deserialize(reader), SpiderConfiguration)
                 ' Only project is kept; the loaded instance itself is dropped.
-                project = configurations.project
+                project = loadedConfiguration.project
             End Using
         End Using
     End Sub

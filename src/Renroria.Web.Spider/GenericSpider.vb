@@ -256,12 +256,12 @@ Public Class GenericSpider
                 Directory.CreateDirectory(spiderConfiguration.GetScreenshotsPath())
             End If
 
-            Dim objectRepositoryGoodPage As ObjectRepositoryPage = objectRepository.GetPage(page)
+            Dim enrolledPage As ObjectRepositoryPage = objectRepository.GetPage(page)
 
-            If objectRepositoryGoodPage IsNot Nothing Then
+            If enrolledPage IsNot Nothing Then
                 ' Image holds only the file name, relative to the screenshots path, e.g.
                 ' "Login.png".
-                objectRepositoryGoodPage.Image = page + ".png"
+                enrolledPage.Image = page + ".png"
             End If
 
             applicationController.SaveScreenShot(Path.Combine(spiderConfiguration.GetScreenshotsPath(), page + ".png"), True)
@@ -301,15 +301,15 @@ Public Class GenericSpider
                 ' example, Image "p1.png" with Name "Login" is moved to "Login.png".
                 For Each objectRepositoryPage As ObjectRepositoryPage In objectRepository.GetListOfPages
                     If Not String.IsNullOrEmpty(objectRepositoryPage.Image) Then
-                        Dim objectRepositopyPageImage As String = Path.Combine(spiderConfiguration.GetScreenshotsPath(), objectRepositoryPage.Image)
+                        Dim currentPageImage As String = Path.Combine(spiderConfiguration.GetScreenshotsPath(), objectRepositoryPage.Image)
                         Dim desiredPageImage As String = Path.Combine(spiderConfiguration.GetScreenshotsPath(), objectRepositoryPage.Name + ".png")
-                        If (objectRepositopyPageImage <> desiredPageImage AndAlso File.Exists(objectRepositopyPageImage)) Then
+                        If (currentPageImage <> desiredPageImage AndAlso File.Exists(currentPageImage)) Then
                             ' File.Move on .NET Framework does not overwrite, so an existing
                             ' target is deleted first.
                             If (File.Exists(desiredPageImage)) Then
                                 File.Delete(desiredPageImage)
                             End If
-                            File.Move(objectRepositopyPageImage, desiredPageImage)
+                            File.Move(currentPageImage, desiredPageImage)
                         End If
                     End If
                 Next
@@ -355,23 +355,23 @@ Public Class GenericSpider
 
         If spiderConfiguration.EnableHighlights Then
             ' One failing pane is swallowed so that the remaining panes are still highlighted.
-            For Each paneControls As SpiderConfigurationPaneControl In spiderConfiguration.GetListOfPanes()
+            For Each paneControl As SpiderConfigurationPaneControl In spiderConfiguration.GetListOfPanes()
                 Try
                     Dim size As Integer = 2
                     Dim color As String = "red"
                     Dim borderStyle As String = "dashed"
 
-                    Dim paneElement As IWebElement = driver.FindElement(By.XPath(paneControls.Locator))
+                    Dim paneElement As IWebElement = driver.FindElement(By.XPath(paneControl.Locator))
                     If paneElement Is Nothing Then
                         Continue For
                     End If
                     ' Menu panes are yellow, component panes orange and page panes green; any
                     ' other type keeps red.
-                    If paneControls.Type = SpiderPaneControlType.Menu Then
+                    If paneControl.Type = SpiderPaneControlType.Menu Then
                         color = "yellow"
-                    ElseIf paneControls.Type = SpiderPaneControlType.Component Then
+                    ElseIf paneControl.Type = SpiderPaneControlType.Component Then
                         color = "orange"
-                    ElseIf paneControls.Type = SpiderPaneControlType.Page Then
+                    ElseIf paneControl.Type = SpiderPaneControlType.Page Then
                         color = "green"
                     End If
 
