@@ -151,7 +151,6 @@ namespace Renroria.Web.TestGenerator
                 // The file is named after the page: page "Order" gives "OrderFactory.cs".
                 var fileName = directory + "\\" + page.Name + "Factory.cs";
 
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 // Passing false selects the regular factory class. The extension variant below
                 // passes true.
@@ -216,7 +215,6 @@ namespace Renroria.Web.TestGenerator
                 // With no sub-project the file is "LoginTests.cs". With sub-project "Admin" it is
                 // "LoginAdminTests.cs".
                 var name = string.Format("{0}\\Login{1}Tests.cs", directory, (configuration.SubProjectName != null ? configuration.SubProjectName : ""));
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorLoginTests.GenerateTestLoginTestsClass(configuration);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, name);
@@ -246,7 +244,6 @@ namespace Renroria.Web.TestGenerator
                 }
 
                 var fileName = directory + "\\" + menu.Name + "Tests.cs";
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorMenuTests.GenerateTestMenuTestsClass(configuration, menu);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -275,7 +272,6 @@ namespace Renroria.Web.TestGenerator
                 }
 
                 var fileName = directory + "\\" + page.Name + "Tests.cs";
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorPageTests.GeneratePageTestClass(objectRepository, configuration, page);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -305,7 +301,6 @@ namespace Renroria.Web.TestGenerator
                 }
 
                 var fileName = directory + "\\" + component.Name + "Tests.cs";
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorComponentTests.GenerateComponentTestClass(objectRepository, configuration, component);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -336,7 +331,6 @@ namespace Renroria.Web.TestGenerator
                 // The suffix keeps the navigation, fill form and record files for a page distinct
                 // from its page test file "<Page>Tests.cs".
                 var fileName = directory + "\\" + page.Name + "NavigationTests.cs";
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorNavigationTests.GenerateTestNavigationClass(objectRepository, configuration, page);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -365,7 +359,6 @@ namespace Renroria.Web.TestGenerator
                 }
 
                 var fileName = directory + "\\" + page.Name + "FillFormTests.cs";
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorFillFormTests.GenerateTestFillFormTestsClass(objectRepository, configuration, page);
 
@@ -395,7 +388,6 @@ namespace Renroria.Web.TestGenerator
                 }
 
                 var fileName = directory + "\\" + page.Name + "RecordTests.cs";
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorRecordTests.GenerateTestRecordTestsClass(objectRepository, configuration, page);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -404,7 +396,6 @@ namespace Renroria.Web.TestGenerator
 
         internal void SaveBaseTestFixtureFile(string fileName)
         {
-            var listOfHeaderLines = new List<string>();
             var listOfHeaderCodeLines = GenerateSourceCodeHeader();
             var listOfCodeLines = GenericTestGeneratorBaseTestFixture.GenerateBaseTestFixtureClass(configuration);
             SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -412,7 +403,6 @@ namespace Renroria.Web.TestGenerator
 
         internal void SaveBaseTestFixtureConfigurationFile(string fileName)
         {
-            var listOfHeaderLines = new List<string>();
             var listOfHeaderCodeLines = GenerateSourceCodeHeader();
             var listOfCodeLines = GenericTestGeneratorBaseTestFixtureConfiguration.GenerateBaseTestFixtureConfigurationClass(configuration);
             SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -437,7 +427,6 @@ namespace Renroria.Web.TestGenerator
                 {
                      fileName = directory + "\\" + configuration.ProjectName + configuration.SubProjectName + "UserModel.cs";
                 }
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorUtilities.GenerateTestUserModel(configuration);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);
@@ -460,7 +449,6 @@ namespace Renroria.Web.TestGenerator
                      fileName = directory + "\\" + configuration.ProjectName + configuration.SubProjectName + "UserModelFactory.cs";
                 }
 
-                var listOfHeaderLines = new List<string>();
                 var listOfHeaderCodeLines = GenerateSourceCodeHeader();
                 var listOfCodeLines = GenericTestGeneratorFactories.GenerateTestUserModelFactory(configuration);
                 SaveSourceCodeFile(listOfHeaderCodeLines, listOfCodeLines, fileName);

@@ -73,15 +73,14 @@ namespace Renroria.Web.TestGenerator
         internal static List<string> GenerateTestsFillFormMethod(ObjectRepositoryControl control)
         {
             var lines = new List<string>();
-            var controlName = control.Name;
 
             lines.Add(string.Format(""));
             lines.Add(string.Format("[Test]"));
             // The control name is used directly as the method suffix, the getter suffix and the
             // model member name. It must be a valid C# identifier that matches all three.
-            lines.Add(string.Format("public void FillForm_Property_{0}_Expected_To_Be_Equal_Data()", controlName));
+            lines.Add(string.Format("public void FillForm_Property_{0}_Expected_To_Be_Equal_Data()", control.Name));
             lines.Add(string.Format("{{"));
-            lines.Add(string.Format("Assert.That(frontPage.Get{1}(), Is.EqualTo(data.{0}), \"Property '{0}' expected to be equal factory data\");", controlName, control.Name));
+            lines.Add(string.Format("Assert.That(frontPage.Get{0}(), Is.EqualTo(data.{0}), \"Property '{0}' expected to be equal factory data\");", control.Name));
             lines.Add(string.Format("}}"));
             return lines;
         }

@@ -17,11 +17,9 @@ namespace Renroria.Web.TestGenerator
             if (configuration.Url == null)
                 throw new ArgumentException($"Configuration ApplicationURL must have a value...");
 
-            List<string> lines = new List<string>(); 
-
             // Placeholders $0 to $2 take the namespace, browser and URL. Each line is trimmed, so
             // the template's indentation is lost.
-            lines = Properties.Resources.BaseTestFixtureConfiguration.Replace("$0", configuration.NameSpaceTests).Replace("$1", configuration.Browser).Replace("$2", configuration.Url).Split(new[] { Environment.NewLine }, StringSplitOptions.None).Select(p => p.Trim()).ToList();
+            List<string> lines = Properties.Resources.BaseTestFixtureConfiguration.Replace("$0", configuration.NameSpaceTests).Replace("$1", configuration.Browser).Replace("$2", configuration.Url).Split(new[] { Environment.NewLine }, StringSplitOptions.None).Select(p => p.Trim()).ToList();
 
             return lines;
         }

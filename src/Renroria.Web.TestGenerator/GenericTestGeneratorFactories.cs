@@ -126,7 +126,7 @@ namespace Renroria.Web.TestGenerator
 				}
 				if (control.Type.StartsWith(GeneratorUtilities.sWebFileBox))
 				{
-					return string.Format("data.{0} = \"{1}\";", control.Name, GenericRandomizer.GenerateRandomFilePath(8).ToString());
+					return string.Format("data.{0} = \"{1}\";", control.Name, GenericRandomizer.GenerateRandomFilePath(8));
 				}
 				if (control.Type.StartsWith(GeneratorUtilities.sWebSpinBox))
 				{
