@@ -9,4 +9,4 @@ export PATH="$root/stubs:$PATH"
 export NUGET="$packages/nuget.commandline/6.12.5/tools/NuGet.exe"
 export NUNITCONSOLE="$packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe"
 export MSBUILD=/usr/lib/mono/xbuild/14.0/bin/xbuild.exe
-export RENRORIA_LIBRARY_PATH="$root/017_FenleLia/src/bin/Debug/net48"
+export RENRORIA_LIBRARY_PATH="$root/src/FenleLia/bin/Debug/net48"

@@ -34,8 +34,8 @@ namespace FenleLia
         public event OnAfterSelectViewItemHandler OnAfterSelectTreeViewItem;
 
         private string projectName;
-        private string menusPath;
-        private string modelsPath;
+        private string codeGeneratorPath;
+        private string testGeneratorPath;
 
         private IContainer components;
         private TreeView treeViewCtrl;
@@ -69,14 +69,14 @@ namespace FenleLia
                 this.contextMenu.Show(control, e.Location);
 
                 // Handle selected solution
-                if (e.Node.ImageIndex == 0)
+                if (e.Node.ImageIndex == (int)SolutionTypes.Solution)
                 {
                     this.solutionContextMenuOpenExplorer.Enabled = true;
                     this.solutionContextMenuOpenVisualStudio.Enabled = true;
                 }
 
                 // Handle selected file
-                else if (e.Node.ImageIndex == 3)
+                else if (e.Node.ImageIndex == (int)SolutionTypes.Class)
                 {
                     // Read back from SelectedNode, which was set to e.Node above, so it is the
                     // clicked node. Tag is always set for file nodes built by
@@ -89,43 +89,43 @@ namespace FenleLia
                         // Branch order matters: the first matching prefix wins. The models
                         // Extensions user-model file must be tested before the general models
                         // Extensions prefix, or it would enable Create Extension Method.
-                        if (value.StartsWith(this.menusPath + "\\Menus\\"))
+                        if (value.StartsWith(this.codeGeneratorPath + "\\Menus\\"))
                         {
                             this.solutionContextMenuCreateExtensionClass.Enabled = true;
                         }
-                        else if (value.StartsWith(this.menusPath + "\\Components\\"))
+                        else if (value.StartsWith(this.codeGeneratorPath + "\\Components\\"))
                         {
                             this.solutionContextMenuCreateExtensionClass.Enabled = true;
                         }
-                        else if (value.StartsWith(this.menusPath + "\\Pages\\"))
+                        else if (value.StartsWith(this.codeGeneratorPath + "\\Pages\\"))
                         {
                             this.solutionContextMenuCreateExtensionClass.Enabled = true;
                         }
-                        else if (value.StartsWith(this.menusPath + "\\Base") && !value.Contains("BaseModel"))
+                        else if (value.StartsWith(this.codeGeneratorPath + "\\Base") && !value.Contains("BaseModel"))
                         {
                             this.solutionContextMenuCreateExtensionClass.Enabled = true;
                         }
-                        else if (value.StartsWith(this.modelsPath + "\\" + this.projectName + "UserModel.cs"))
+                        else if (value.StartsWith(this.testGeneratorPath + "\\" + this.projectName + "UserModel.cs"))
                         {
                             this.solutionContextMenuCreateExtensionClass.Enabled = true;
                         }
-                        else if (value.StartsWith(this.modelsPath + "\\" + this.projectName + "UserModelFactory.cs"))
+                        else if (value.StartsWith(this.testGeneratorPath + "\\" + this.projectName + "UserModelFactory.cs"))
                         {
                             this.solutionContextMenuCreateExtensionClass.Enabled = true;
                         }
-                        else if (value.StartsWith(this.modelsPath + "\\Factories\\"))
+                        else if (value.StartsWith(this.testGeneratorPath + "\\Factories\\"))
                         {
                             this.solutionContextMenuCreateExtensionClass.Enabled = true;
                         }
-                        else if (value.StartsWith(this.menusPath + "\\Extensions\\"))
+                        else if (value.StartsWith(this.codeGeneratorPath + "\\Extensions\\"))
                         {
                             this.solutionContextMenuCreateExtensionMethod.Enabled = true;
                         }
-                        else if (value.StartsWith(this.modelsPath + "\\Extensions\\" + this.projectName + "UserModel.cs"))
+                        else if (value.StartsWith(this.testGeneratorPath + "\\Extensions\\" + this.projectName + "UserModel.cs"))
                         {
                             this.solutionContextMenuCreateExtensionMethod.Enabled = false;
                         }
-                        else if (value.StartsWith(this.modelsPath + "\\Extensions\\"))
+                        else if (value.StartsWith(this.testGeneratorPath + "\\Extensions\\"))
                         {
                             this.solutionContextMenuCreateExtensionMethod.Enabled = true;
                         }
@@ -189,7 +189,7 @@ namespace FenleLia
             {
                 text = text + " - " + configuration.ProjectName;
             }
-            TreeNode root = new TreeNode(text, 0, 0);
+            TreeNode root = new TreeNode(text, (int)SolutionTypes.Solution, (int)SolutionTypes.Solution);
             // The root's Tag is the solution path and may be null or empty. GetSelectedNodeTag
             // returns null for a null Tag.
             root.Tag = configuration.SolutionPath;
@@ -225,8 +225,8 @@ namespace FenleLia
             this.projectName = configuration.ProjectName;
             // Saved only after the tree is built, and skipped by the early return when there is no
             // solution path. In that case the prefixes from the previous load stay in place.
-            this.menusPath = configuration.GetCodeGeneratorPath().Replace(Path.DirectorySeparatorChar, '\\');
-            this.modelsPath = configuration.GetTestGeneratorPath().Replace(Path.DirectorySeparatorChar, '\\');
+            this.codeGeneratorPath = configuration.GetCodeGeneratorPath().Replace(Path.DirectorySeparatorChar, '\\');
+            this.testGeneratorPath = configuration.GetTestGeneratorPath().Replace(Path.DirectorySeparatorChar, '\\');
         }
 
         internal void SelectTreeViewControl()
@@ -302,7 +302,7 @@ namespace FenleLia
             }
 
             // Add the node to the parent node
-            TreeNode parentNode = new TreeNode(Path.GetFileName(path), 1, 1);
+            TreeNode parentNode = new TreeNode(Path.GetFileName(path), (int)SolutionTypes.Project, (int)SolutionTypes.Project);
             parentNode.Tag = path;
             root.Nodes.Add(parentNode);
 
@@ -328,7 +328,7 @@ namespace FenleLia
                         folderName != "obj" &&
                         folderName != "Properties")
                     {
-                        TreeNode subNode = new TreeNode(Path.GetFileName(subDirectoryEntry), 2, 2);
+                        TreeNode subNode = new TreeNode(Path.GetFileName(subDirectoryEntry), (int)SolutionTypes.Folder, (int)SolutionTypes.Folder);
                         subNode.Tag = subDirectoryEntry;
 
                         // Add the node as a child of the folder node
@@ -340,11 +340,11 @@ namespace FenleLia
                 }
 
                 // Get all cs files in the folder
-                List<string> classDirectoryEntries = Directory.GetFiles(directory, "*.cs").ToList();
-                foreach (var classDirectoryEntry in classDirectoryEntries)
+                List<string> classFiles = Directory.GetFiles(directory, "*.cs").ToList();
+                foreach (var classFile in classFiles)
                 {
-                    TreeNode subNode = new TreeNode(Path.GetFileName(classDirectoryEntry), 3, 3);
-                    subNode.Tag = classDirectoryEntry;
+                    TreeNode subNode = new TreeNode(Path.GetFileName(classFile), (int)SolutionTypes.Class, (int)SolutionTypes.Class);
+                    subNode.Tag = classFile;
 
                     // Add the node as a child of the folder node
                     parent.Nodes.Add(subNode);

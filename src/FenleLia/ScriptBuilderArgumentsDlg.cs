@@ -409,7 +409,7 @@ namespace FenleLia
             List<String> arguments = new List<string>();
             // Method must contain '(' at this point; IndexOf returns -1 otherwise and Substring
             // throws. Example: "AssertTrue(bool Actual)" gives the name "AssertTrue".
-            String method = this.Method.Substring(0, this.Method.IndexOf('('));
+            String methodName = this.Method.Substring(0, this.Method.IndexOf('('));
             // Only three text boxes exist; a fourth or later entry gets an empty argument, which
             // is quoted as "" when its type is string.
             for (int i = 0; i < this.MapOfMethodArguments.Count; i++)
@@ -461,7 +461,7 @@ namespace FenleLia
             }
             // Arguments are joined with ", " in dictionary order. Example: name "AssertEqualTo"
             // with arguments x, "5", "msg" gives AssertEqualTo(x, "5", "msg").
-            this.Method = method + "(" + String.Join(", ", arguments.ToArray()) + ")";
+            this.Method = methodName + "(" + String.Join(", ", arguments.ToArray()) + ")";
         }
     }
 }

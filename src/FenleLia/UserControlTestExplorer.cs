@@ -143,7 +143,7 @@ namespace FenleLia
                 this.contextMenuTest.Show(treeView, e.Location);
 
                 // populate context menu based upon the type of selection
-                if (e.Node.ImageIndex == 1 /* Project */)
+                if (e.Node.ImageIndex == (int)TestTypes.Project)
                 {
                     // SelectedNode was just set to e.Node, so this check only matters if selecting
                     // that node failed.
@@ -153,7 +153,7 @@ namespace FenleLia
                     }
                 }
 
-                else if (e.Node.ImageIndex == 2 /* Folder */)
+                else if (e.Node.ImageIndex == (int)TestTypes.Category)
                 {
                     TreeNode selectedNode = this.treeViewCtrl.SelectedNode;
 
@@ -166,7 +166,7 @@ namespace FenleLia
                     }
                 }
 
-                else if (e.Node.ImageIndex == 3 /* FixtureFile */)
+                else if (e.Node.ImageIndex == (int)TestTypes.Class)
                 {
                     // Only test class nodes offer debug runs; folders and the generator folder run
                     // in standard mode only.
@@ -179,7 +179,7 @@ namespace FenleLia
                     }
                 }
 
-                else if (e.Node.ImageIndex == 4 /* Report */)
+                else if (e.Node.ImageIndex == (int)TestTypes.Results)
                 {
                     // The report node is the only one offering clear and open-in-browser.
                     if (this.treeViewCtrl.SelectedNode != null)
@@ -270,7 +270,7 @@ namespace FenleLia
                 rootName = rootName + " - " + configuration.ProjectName;
             }
 
-            TreeNode rootNode = new TreeNode(rootName, 0, 0);
+            TreeNode rootNode = new TreeNode(rootName, (int)TestTypes.Solution, (int)TestTypes.Solution);
             // The root node is always added, even with no solution path, so SelectNodeByTag can
             // always search from Nodes[0].
             rootNode.Tag = configuration.SolutionPath;
@@ -395,7 +395,7 @@ namespace FenleLia
             // A missing generator folder adds nothing, not even its folder node.
             if (Directory.Exists(path))
             {
-                TreeNode pathNode = new TreeNode(Path.GetFileName(path), 1, 1);
+                TreeNode pathNode = new TreeNode(Path.GetFileName(path), (int)TestTypes.Project, (int)TestTypes.Project);
                 pathNode.Tag = path;
                 rootNode.Nodes.Add(pathNode);
 
@@ -405,14 +405,14 @@ namespace FenleLia
 
                 foreach (string file in files)
                 {
-                    string read = FrameworkManagerProject.ReadFile(file);
+                    string fileContents = FrameworkManagerProject.ReadFile(file);
 
                     // Files that are not NUnit test classes are ignored, so ordinary helper
                     // sources never show up.
-                    if (NunitTestUtilities.IsNunitTestClass(read))
+                    if (NunitTestUtilities.IsNunitTestClass(fileContents))
                     {
-                        string className = NunitTestUtilities.GetTestClassName(read);
-                        string testCategory = NunitTestUtilities.GetLastTestCategory(read);
+                        string className = NunitTestUtilities.GetTestClassName(fileContents);
+                        string testCategory = NunitTestUtilities.GetLastTestCategory(fileContents);
 
                         TreeNode testCategoryNode = null;
 
@@ -425,7 +425,7 @@ namespace FenleLia
 
                         if (testCategoryNode == null)
                         {
-                            testCategoryNode = new TreeNode(testCategory, 2, 2);
+                            testCategoryNode = new TreeNode(testCategory, (int)TestTypes.Category, (int)TestTypes.Category);
                             testCategoryNode.Name = testCategory;
                             // The category node's tag is the directory of the first file found in
                             // it. Later files of the same category in other folders do not change
@@ -438,7 +438,7 @@ namespace FenleLia
                         // file found wins its tag.
                         if (testCategoryNode.Nodes.Find(className, false).Length == 0)
                         {
-                            TreeNode testNode = new TreeNode(className, 3, 3);
+                            TreeNode testNode = new TreeNode(className, (int)TestTypes.Class, (int)TestTypes.Class);
                             testNode.Name = className;
                             testNode.Tag = file;
                             testCategoryNode.Nodes.Add(testNode);
@@ -462,7 +462,7 @@ namespace FenleLia
 
             if (File.Exists(filePath))
             {
-                TreeNode testNode = new TreeNode("Test Report", 4, 4);
+                TreeNode testNode = new TreeNode("Test Report", (int)TestTypes.Results, (int)TestTypes.Results);
                 // The name is "Index.html", so this node's name does not end in "Tests" and it
                 // never gets run actions.
                 testNode.Name = Path.GetFileName(filePath);

@@ -184,15 +184,15 @@ namespace FenleLia
             // Types 5 and 2 are menus, 6 and 3 are components, and 7 and 4 are pages. With "Edit
             // Container" as the designer title, type 6 in edit mode shows "Edit Component". Any
             // other type keeps the word "Container".
-            if (ContainerType == 5 || ContainerType == 2)
+            if (ContainerType == (int)RepositoryTypes.Menu || ContainerType == (int)RepositoryTypes.Menus)
             {
                 this.Text = this.Text.Replace("Container", "Menu");
             }
-            else if (ContainerType == 6 || ContainerType == 3)
+            else if (ContainerType == (int)RepositoryTypes.Component || ContainerType == (int)RepositoryTypes.Components)
             {
                 this.Text = this.Text.Replace("Container", "Component");
             }
-            else if (ContainerType == 7 || ContainerType == 4)
+            else if (ContainerType == (int)RepositoryTypes.Page || ContainerType == (int)RepositoryTypes.Pages)
             {
                 this.Text = this.Text.Replace("Container", "Page");
             }
@@ -209,7 +209,7 @@ namespace FenleLia
 
             // The controls view is always built. The menu methods view is built and shown only for
             // menu types, and it replaces the controls view on screen.
-            if (ContainerType == 5 || ContainerType == 2)
+            if (ContainerType == (int)RepositoryTypes.Menu || ContainerType == (int)RepositoryTypes.Menus)
             {
                 groupBoxMenuMethods.Visible = true;
                 groupBoxControls.Visible = false;
@@ -270,12 +270,12 @@ namespace FenleLia
             listViewCtrlMenus.ListViewCtrl.Columns.Add("Type", 90, HorizontalAlignment.Left);
             listViewCtrlMenus.ListViewCtrl.Columns.Add("Path", 180, HorizontalAlignment.Left);
             listViewCtrlMenus.ListViewCtrl.Columns.Add("Target", 140, HorizontalAlignment.Left);
-            foreach (var control in ListOfMenuMethods)
+            foreach (var method in ListOfMenuMethods)
             {
-                var listviewItem = new ListViewItem(control.Name);
+                var listviewItem = new ListViewItem(method.Name);
                 listviewItem.SubItems.Add("WebMenu");
-                listviewItem.SubItems.Add(control.Path);
-                listviewItem.SubItems.Add(control.Target);
+                listviewItem.SubItems.Add(method.Path);
+                listviewItem.SubItems.Add(method.Target);
 
                 listViewCtrlMenus.ListViewCtrl.Items.Add(listviewItem);
             }
@@ -298,10 +298,10 @@ namespace FenleLia
         /// </summary>
         private void InitializePlaceholders()
         {
-            textboxPlaceholders.Add(new TextBoxPlaceholder(txtName as TextBoxBase, "NamePage "));
-            textboxPlaceholders.Add(new TextBoxPlaceholder(txtIdentifierTitle as TextBoxBase, "Google "));
-            textboxPlaceholders.Add(new TextBoxPlaceholder(txtIdentifierLocation as TextBoxBase, "/products "));
-            textboxPlaceholders.Add(new TextBoxPlaceholder(txtIdentifierLocator as TextBoxBase, "By.XPath(\"//h1[normalize-space()='Home']\") "));
+            textboxPlaceholders.Add(new TextBoxPlaceholder(txtName, "NamePage "));
+            textboxPlaceholders.Add(new TextBoxPlaceholder(txtIdentifierTitle, "Google "));
+            textboxPlaceholders.Add(new TextBoxPlaceholder(txtIdentifierLocation, "/products "));
+            textboxPlaceholders.Add(new TextBoxPlaceholder(txtIdentifierLocator, "By.XPath(\"//h1[normalize-space()='Home']\") "));
         }
 
 
@@ -342,7 +342,7 @@ namespace FenleLia
 
                 SaveControlsView();
 
-                if (ContainerType == 5 || ContainerType == 2)
+                if (ContainerType == (int)RepositoryTypes.Menu || ContainerType == (int)RepositoryTypes.Menus)
                 {
                     SaveMenuMethodsView();
                 }
@@ -437,34 +437,34 @@ namespace FenleLia
         /// 
         /// </summary>
         /// <param name="sender"></param>
-        private void SelectEditListViewItem(ListViewItem sender)
+        private void SelectEditListViewItem(ListViewItem listviewItem)
         {
             ObjectRepositoryControlDlg objectRepositoryControlDlg = new ObjectRepositoryControlDlg(m_genericObjectRepository, ListOfCustomControls);
 
-            objectRepositoryControlDlg.ControlName = sender.SubItems[0].Text;
-            objectRepositoryControlDlg.ControlType = sender.SubItems[1].Text;
-            objectRepositoryControlDlg.ControlLocator = sender.SubItems[2].Text;
-            objectRepositoryControlDlg.ControlTarget = sender.SubItems[3].Text;
+            objectRepositoryControlDlg.ControlName = listviewItem.SubItems[0].Text;
+            objectRepositoryControlDlg.ControlType = listviewItem.SubItems[1].Text;
+            objectRepositoryControlDlg.ControlLocator = listviewItem.SubItems[2].Text;
+            objectRepositoryControlDlg.ControlTarget = listviewItem.SubItems[3].Text;
             // An empty Ignore cell leaves the child dialog at its default. Otherwise the cell can
             // only hold "True", which Boolean.Parse accepts.
-            if (!string.IsNullOrEmpty(sender.SubItems[4].Text))
+            if (!string.IsNullOrEmpty(listviewItem.SubItems[4].Text))
             {
-                objectRepositoryControlDlg.Ignored = Boolean.Parse(sender.SubItems[4].Text);
+                objectRepositoryControlDlg.Ignored = Boolean.Parse(listviewItem.SubItems[4].Text);
             }
 
             if (objectRepositoryControlDlg.ShowDialog(this) == DialogResult.OK)
             {
-                sender.SubItems[0].Text = objectRepositoryControlDlg.ControlName;
-                sender.SubItems[1].Text = objectRepositoryControlDlg.ControlType;
-                sender.SubItems[2].Text = objectRepositoryControlDlg.ControlLocator;
-                sender.SubItems[3].Text = objectRepositoryControlDlg.ControlTarget;
+                listviewItem.SubItems[0].Text = objectRepositoryControlDlg.ControlName;
+                listviewItem.SubItems[1].Text = objectRepositoryControlDlg.ControlType;
+                listviewItem.SubItems[2].Text = objectRepositoryControlDlg.ControlLocator;
+                listviewItem.SubItems[3].Text = objectRepositoryControlDlg.ControlTarget;
                 if (objectRepositoryControlDlg.Ignored.ToString() == "True")
                 {
-                    sender.SubItems[4].Text = objectRepositoryControlDlg.Ignored.ToString();
+                    listviewItem.SubItems[4].Text = objectRepositoryControlDlg.Ignored.ToString();
                 }
                 else
                 {
-                    sender.SubItems[4].Text = "";
+                    listviewItem.SubItems[4].Text = "";
                 }
             }
         }
@@ -478,12 +478,12 @@ namespace FenleLia
             ListOfMenuMethods.Clear();
             foreach (ListViewItem listviewItem in listViewCtrlMenus.ListViewCtrl.Items)
             {
-                ObjectRepositoryMenuMethod control = new ObjectRepositoryMenuMethod();
-                control.Name = listviewItem.SubItems[0].Text;
-                control.Path = listviewItem.SubItems[2].Text;
-                control.Target = listviewItem.SubItems[3].Text;
+                ObjectRepositoryMenuMethod method = new ObjectRepositoryMenuMethod();
+                method.Name = listviewItem.SubItems[0].Text;
+                method.Path = listviewItem.SubItems[2].Text;
+                method.Target = listviewItem.SubItems[3].Text;
 
-                ListOfMenuMethods.Add(control);
+                ListOfMenuMethods.Add(method);
             }
         }
 
@@ -523,19 +523,19 @@ namespace FenleLia
         /// 
         /// </summary>
         /// <param name="sender"></param>
-        private void SelectMenuMethodsEditListViewItem(ListViewItem sender)
+        private void SelectMenuMethodsEditListViewItem(ListViewItem listviewItem)
         {
             ObjectRepositoryMenuMethodDlg objectRepositoryMenuMethodDlg = new ObjectRepositoryMenuMethodDlg(m_genericObjectRepository);
 
-            objectRepositoryMenuMethodDlg.MenuMethodName = sender.SubItems[0].Text;
-            objectRepositoryMenuMethodDlg.MenuMethodPath = sender.SubItems[2].Text;
-            objectRepositoryMenuMethodDlg.MenuMethodTarget = sender.SubItems[3].Text;
+            objectRepositoryMenuMethodDlg.MenuMethodName = listviewItem.SubItems[0].Text;
+            objectRepositoryMenuMethodDlg.MenuMethodPath = listviewItem.SubItems[2].Text;
+            objectRepositoryMenuMethodDlg.MenuMethodTarget = listviewItem.SubItems[3].Text;
 
             if (objectRepositoryMenuMethodDlg.ShowDialog(this) == DialogResult.OK)
             {
-                sender.SubItems[0].Text = objectRepositoryMenuMethodDlg.MenuMethodName;
-                sender.SubItems[2].Text = objectRepositoryMenuMethodDlg.MenuMethodPath;
-                sender.SubItems[3].Text = objectRepositoryMenuMethodDlg.MenuMethodTarget;
+                listviewItem.SubItems[0].Text = objectRepositoryMenuMethodDlg.MenuMethodName;
+                listviewItem.SubItems[2].Text = objectRepositoryMenuMethodDlg.MenuMethodPath;
+                listviewItem.SubItems[3].Text = objectRepositoryMenuMethodDlg.MenuMethodTarget;
             }
         }
 
@@ -543,16 +543,16 @@ namespace FenleLia
         /// 
         /// </summary>
         /// <param name="sender"></param>
-        private void ScrollToLastItemListView(ListView sender)
+        private void ScrollToLastItemListView(ListView listView)
         {
-            var itemNumber = sender.Items.Count - 1;
+            var itemNumber = listView.Items.Count - 1;
             if (itemNumber == -1)
                 return;
 
-            sender.SelectedItems.Clear();
-            sender.Items[itemNumber].Selected = true;
-            sender.Items[itemNumber].Focused = true;
-            sender.Select();
+            listView.SelectedItems.Clear();
+            listView.Items[itemNumber].Selected = true;
+            listView.Items[itemNumber].Focused = true;
+            listView.Select();
         }
 
         #region Windows Form Designer generated code

@@ -12,11 +12,6 @@ namespace FenleLia {
     /// steps; on OK the steps are copied into ListOfActionwords in list order.
     /// </summary>
     public class ScriptBuilderDlg : Form {
-        /// <summary>
-        /// Image index that marks an actionword as a getter/validation step; such steps need at
-        /// least one earlier step that assigned a variable.
-        /// </summary>
-        private const int GetterIndex = 5;
         private static ScriptBuilderProject scriptBuilderProject;
         private string identifier;
         private string category;
@@ -334,13 +329,13 @@ namespace FenleLia {
                 }
                 // Getter steps compare against earlier variables, so with no assignment step there
                 // is nothing to pass and the step is refused.
-                if ((type == GetterIndex) && (getters.Count == 0)) {
+                if ((type == (int)ActionwordTypeIds.Validation) && (getters.Count == 0)) {
                     MessageBox.Show("No getter varibles steps are defined in the steps...", Properties.Resources.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error);
                     return;
                 }
                 ScriptBuilderArgumentsDlg pageActionArgumentsDlg = new ScriptBuilderArgumentsDlg(methodArguments, getters);
                 pageActionArgumentsDlg.Method = method;
-                if (type == GetterIndex) { pageActionArgumentsDlg.IsValidation = true; }
+                if (type == (int)ActionwordTypeIds.Validation) { pageActionArgumentsDlg.IsValidation = true; }
                 if (pageActionArgumentsDlg.ShowDialog() == DialogResult.OK) {
                     method = pageActionArgumentsDlg.Method;
                 }

@@ -228,7 +228,7 @@ namespace FenleLia
             // Running the whole solution (index 1) wipes the Results folder first, so the report
             // holds only this run. Single-file and single-test runs keep earlier results and add
             // to them.
-            if (imageIndex == 1 && Directory.Exists(workingDirectory))
+            if (imageIndex == (int)TestTypes.Project && Directory.Exists(workingDirectory))
             {
                 Directory.Delete(workingDirectory, true);
             }
@@ -281,21 +281,21 @@ namespace FenleLia
             int exitCode = 1;
             // Index 1 runs the whole solution, 2 runs one file by its name, and 3 runs one class
             // as "namespace.class". Any other value throws.
-            if (imageIndex == 1)
+            if (imageIndex == (int)TestTypes.Project)
             {
                 // Solution
                 runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Project.ToString();
                 runConfiguration.TestName = "";
                 exitCode = NunitConsoleUtilities.RunNunitTest(runConfiguration);
             }
-            else if (imageIndex == 2)
+            else if (imageIndex == (int)TestTypes.Category)
             {
                 //Single File
                 runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Category.ToString();
                 runConfiguration.TestName = System.IO.Path.GetFileNameWithoutExtension(filePath);
                 exitCode = NunitConsoleUtilities.RunNunitTest(runConfiguration);
             }
-            else if (imageIndex == 3)
+            else if (imageIndex == (int)TestTypes.Class)
             {
                 //Single Test
                 runConfiguration.TestType = NunitConsoleRunConfiguration.NunitOptions.Class.ToString();
@@ -413,17 +413,17 @@ namespace FenleLia
         public static ObjectRepositoryContainer GetRepositoryContainer(GenericObjectRepository objectRepository, string name, int imageIndex)
         {
             ObjectRepositoryContainer container = null;
-            // Only indices 5 (menu), 6 (component) and 7 (page) are looked up. Any other index
+            // Only the menu, component and page indices are looked up. Any other index
             // returns null.
-            if (imageIndex == 5)
+            if (imageIndex == (int)RepositoryTypes.Menu)
             {
                 container = objectRepository.GetMenu(name);
             }
-            else if (imageIndex == 6)
+            else if (imageIndex == (int)RepositoryTypes.Component)
             {
                 container = objectRepository.GetComponent(name);
             }
-            else if (imageIndex == 7)
+            else if (imageIndex == (int)RepositoryTypes.Page)
             {
                 container = objectRepository.GetPage(name);
             }

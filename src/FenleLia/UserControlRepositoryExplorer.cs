@@ -59,7 +59,7 @@ namespace FenleLia
                 contextMenuStrip1.Show(tView, e.Location);
 
                 // Set which menu items are enabled/active.
-                if ((e.Node.ImageIndex == 2) || (e.Node.ImageIndex == 3) || (e.Node.ImageIndex == 4))
+                if ((e.Node.ImageIndex == (int)RepositoryTypes.Menus) || (e.Node.ImageIndex == (int)RepositoryTypes.Components) || (e.Node.ImageIndex == (int)RepositoryTypes.Pages))
                 {
                     // Folder nodes only allow Add, since a new entry needs a category to go into.
                     if (this.treeViewCtrl.SelectedNode != null)
@@ -67,7 +67,7 @@ namespace FenleLia
                         this.repositoryContextMenuAdd.Enabled    = true;
                     }
                 }
-                else if ((e.Node.ImageIndex == 5) || (e.Node.ImageIndex == 6) || (e.Node.ImageIndex == 7))
+                else if ((e.Node.ImageIndex == (int)RepositoryTypes.Menu) || (e.Node.ImageIndex == (int)RepositoryTypes.Component) || (e.Node.ImageIndex == (int)RepositoryTypes.Page))
                 {
                     // Entry nodes only allow Edit and Delete.
                     if (this.treeViewCtrl.SelectedNode != null)
@@ -151,18 +151,18 @@ namespace FenleLia
                 repositoryText = repositoryText + " - " + configuration.ProjectName;
             }
 
-            TreeNode tNodeTest = new TreeNode(repositoryText, 0, 0);
+            TreeNode tNodeTest = new TreeNode(repositoryText, (int)RepositoryTypes.Repository, (int)RepositoryTypes.Repository);
             // Node Name is the key SelectNodeByKey searches on. Entries are keyed by their own
             // name, so an entry named like a category or another entry can be matched instead.
             tNodeTest.Name = RepositoryTypes.Repository.ToString();
 
             // Menu subitems
-            TreeNode tMenu = new TreeNode(RepositoryTypes.Menus.ToString(), 2, 2);
+            TreeNode tMenu = new TreeNode(RepositoryTypes.Menus.ToString(), (int)RepositoryTypes.Menus, (int)RepositoryTypes.Menus);
             tMenu.Name = RepositoryTypes.Menus.ToString();
             // An empty list still leaves the category folder in place, so Add stays reachable.
             foreach (ObjectRepositoryMenu menu in objectRepository.GetOrderedListOfMenus())
             {
-                TreeNode tMenuSub = new TreeNode(menu.Name, 5, 5);
+                TreeNode tMenuSub = new TreeNode(menu.Name, (int)RepositoryTypes.Menu, (int)RepositoryTypes.Menu);
                 tMenuSub.Name = menu.Name;
 
                 tMenu.Nodes.Add(tMenuSub);
@@ -170,11 +170,11 @@ namespace FenleLia
             tNodeTest.Nodes.Add(tMenu);
 
             // Components subitems
-            TreeNode tComponents = new TreeNode(RepositoryTypes.Components.ToString(), 3, 3);
+            TreeNode tComponents = new TreeNode(RepositoryTypes.Components.ToString(), (int)RepositoryTypes.Components, (int)RepositoryTypes.Components);
             tComponents.Name = RepositoryTypes.Components.ToString();
             foreach (ObjectRepositoryComponent component in objectRepository.GetOrderedListOfComponents())
             {
-                TreeNode tComponentSub = new TreeNode(component.Name, 6, 6);
+                TreeNode tComponentSub = new TreeNode(component.Name, (int)RepositoryTypes.Component, (int)RepositoryTypes.Component);
                 tComponentSub.Name = component.Name;
 
                 tComponents.Nodes.Add(tComponentSub);
@@ -182,11 +182,11 @@ namespace FenleLia
             tNodeTest.Nodes.Add(tComponents);
 
             // Pages subitems
-            TreeNode tPages = new TreeNode(RepositoryTypes.Pages.ToString(), 4, 4);
+            TreeNode tPages = new TreeNode(RepositoryTypes.Pages.ToString(), (int)RepositoryTypes.Pages, (int)RepositoryTypes.Pages);
             tPages.Name = RepositoryTypes.Pages.ToString();
             foreach (ObjectRepositoryPage page in objectRepository.GetOrderedListOfPages())
             {
-                TreeNode tPageSub = new TreeNode(page.Name, 7, 7);
+                TreeNode tPageSub = new TreeNode(page.Name, (int)RepositoryTypes.Page, (int)RepositoryTypes.Page);
                 tPageSub.Name = page.Name;
 
                 tPages.Nodes.Add(tPageSub);
@@ -195,7 +195,7 @@ namespace FenleLia
 
             // Report Content
             string reportText = "Repository Report";
-            TreeNode tNodeReport = new TreeNode(reportText, 1, 1);
+            TreeNode tNodeReport = new TreeNode(reportText, (int)RepositoryTypes.Report, (int)RepositoryTypes.Report);
             tNodeReport.Name = reportText;
             tNodeTest.Nodes.Add(tNodeReport);
 
