@@ -201,8 +201,9 @@ namespace Renroria.Web.Controls
             ClickOnElement();
             // A click may start navigation, so the method returns only once document.readyState
             // reports complete. The page a click leaves still reports complete until the next one
-            // replaces it, so that is awaited first, for a second at most.
-            try { new WebDriverWait(Driver, TimeSpan.FromSeconds(1)).Until(ExpectedConditions.StalenessOf(page)); } catch (WebDriverTimeoutException) { }
+            // replaces it, so that is awaited first, for a second at most. A driver may report the
+            // left page's element as no longer in the document instead of as stale.
+            try { new WebDriverWait(Driver, TimeSpan.FromSeconds(1)).Until(ExpectedConditions.StalenessOf(page)); } catch (WebDriverException) { }
             WaitForDocumentIsCompleted();
         }
 
