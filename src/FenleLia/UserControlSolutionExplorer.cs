@@ -328,7 +328,7 @@ namespace FenleLia
                         folderName != "obj" &&
                         folderName != "Properties")
                     {
-                        TreeNode subNode = new TreeNode(Path.GetFileName(subDirectoryEntry), (int)SolutionTypes.Folder, (int)SolutionTypes.Folder);
+                        TreeNode subNode = new TreeNode(folderName, (int)SolutionTypes.Folder, (int)SolutionTypes.Folder);
                         subNode.Tag = subDirectoryEntry;
 
                         // Add the node as a child of the folder node
